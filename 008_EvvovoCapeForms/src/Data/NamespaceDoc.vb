@@ -1,0 +1,7 @@
+Namespace Data
+''' <summary>
+''' Declares no members and is not visible outside this assembly.
+''' </summary>
+Friend Class NamespaceDoc
+End Class
+End Namespace

@@ -1,0 +1,5 @@
+''' <summary>
+''' Declares no members and is not visible outside this assembly.
+''' </summary>
+Friend Class NamespaceDoc
+End Class

@@ -3,12 +3,6 @@ using System.Text;
 
 namespace Evvovo.Cape.Common.IO
 {
-    public enum ArgumentStyle
-    {
-        Windows,
-        Unix
-    }
-
     /// <summary>
     /// Builds a single command-line string; every prefix carries its own leading space, so
     /// ToString() output starts with a space when anything was appended.

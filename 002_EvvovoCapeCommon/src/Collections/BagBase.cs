@@ -172,6 +172,14 @@ namespace Evvovo.Cape.Common.Collections
       get{ return this.totalCount; }
     }
 
+    /// <summary>
+    /// As a collection of pairs the bag holds one pair per key, which CopyTo writes.
+    /// </summary>
+    int ICollection<KeyValuePair<TKey, ICollection<TValue>>>.Count
+    {
+      get{ return this.valuesByKey.Count; }
+    }
+
     public bool IsReadOnly
     {
       get{ return false; }

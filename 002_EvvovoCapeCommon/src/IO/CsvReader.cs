@@ -30,6 +30,11 @@ namespace Evvovo.Cape.Common.IO
         /// </summary>
         private bool isCurrentQuote, isQuotedMode, isFinished, isNewLine;
 
+        /// <summary>
+        /// True until the first term of a line has been read.
+        /// </summary>
+        private bool isLineStart = true;
+
         public CsvReader(string fileName, char separator = ',', int bufferSize = 4000)
             : this(fileName, Encoding.Default, separator, bufferSize)
         { 
@@ -103,7 +108,10 @@ namespace Evvovo.Cape.Common.IO
                 {
                     isCurrentQuote = true;
                 }
-                else if (!isQuotedMode && current.Value == '\n')
+
+                // Checked after the quote handling too: a line feed right behind a closing quote
+                // ends the line.
+                if (!isQuotedMode && current.Value == '\n')
                 {
                     return true;
                 }
@@ -136,14 +144,18 @@ namespace Evvovo.Cape.Common.IO
             if (isNewLine)
             {
                 isNewLine = false;
+                isLineStart = true;
                 return ReadResult.EndOfLine;
             }
-            
+
+            bool lineStart = isLineStart, anyRead = false;
+            isLineStart = false;
             do
             {
                 for (char? nullc = ContinueReading(); nullc != null; nullc = ContinueReading())
                 {
                     char c = nullc.Value;
+                    anyRead = true;
 
                     if (c == '\"')
                     {
@@ -198,10 +210,10 @@ namespace Evvovo.Cape.Common.IO
             while (ReadMore());
 
             // The last term before end of input is returned as Term; only the next call yields
-            // EndOfStream.
+            // EndOfStream. Input that ends right after a line feed has no further line.
             isFinished = true;
 
-            return ReadResult.Term;
+            return (lineStart && !anyRead) ? ReadResult.EndOfStream : ReadResult.Term;
         }
 
         /// <summary>

@@ -50,7 +50,7 @@ namespace Evvovo.Cape.Common.Collections
                 return Dictionary.TryGetValue(key, out value);
 
             // Resort to a slower approach emulating the dictionary
-            value = this.FirstOrDefault(item => Equals(GetKeyForItem(item), key));
+            value = this.FirstOrDefault(item => Comparer.Equals(GetKeyForItem(item), key));
             return value != null;
         }
 
@@ -92,7 +92,7 @@ namespace Evvovo.Cape.Common.Collections
             }
 
             // Resort to a slower approach emulating the dictionary
-            int result = this.Items.TakeWhile(item => !Equals(GetKeyForItem(item), key)).Count();
+            int result = this.Items.TakeWhile(item => !Comparer.Equals(GetKeyForItem(item), key)).Count();
             if (result >= Count)
                 result = -1;
             return result;

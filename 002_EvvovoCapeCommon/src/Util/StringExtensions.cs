@@ -779,12 +779,7 @@ namespace Evvovo.Cape.Common.Util
                 // takes the rest of the string.
                 if (++totalSegments >= max)
                 {
-                    // A remainder of a single character is dropped; "abc" with length 1 and max 3
-                    // yields "a", "b" and nothing more.
-                    if (pos < length - 1)
-                    {
-                        yield return value.Substring(pos);
-                    }
+                    yield return value.Substring(pos);
                     yield break;
                 }
 

@@ -15,6 +15,8 @@ namespace Evvovo.Cape.Common.Env.Util
         /// </summary>
         public EnvValueItem()
         {
+            // Matches the DefaultValue of Env: an item read from XML without env is the fallback.
+            this.Env = EnvType.Unknown;
         }
 
 

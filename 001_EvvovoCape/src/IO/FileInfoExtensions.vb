@@ -19,6 +19,7 @@ Public Module FileInfoExtensions
     ''' <param name = "targetDir">The target directory.</param>
     ''' <returns>The new <see cref = "FileInfo" />.</returns>
     <SuppressMessage("Microsoft.Design", "CA1062: Validate arguments of public methods")>
+    <Extension()>
     Public Function CopyToDirectory(ByVal file As FileInfo, ByVal targetDir As DirectoryInfo) As FileInfo
 
         ' With overwrite False, FileInfo.CopyTo throws IOException if the target file already
@@ -33,6 +34,7 @@ Public Module FileInfoExtensions
     ''' <param name = "targetDir">The target directory.</param>
     ''' <returns>The new <see cref = "FileInfo" />.</returns>
     <SuppressMessage("Microsoft.Design", "CA1062: Validate arguments of public methods")>
+    <Extension()>
     Public Function CopyToDirectory(ByVal file As FileInfo, ByVal targetDir As String) As FileInfo
 
         Return CopyToDirectory(file, targetDir, False)
@@ -49,6 +51,7 @@ Public Module FileInfoExtensions
     ''' </param>
     ''' <returns>The new <see cref="FileInfo"/>.</returns>
     <SuppressMessage("Microsoft.Design", "CA1062:ValidateArgumentsOfPublicMethods")>
+    <Extension()>
     Public Function CopyToDirectory(file As FileInfo, targetDir As DirectoryInfo, overwrite As Boolean) As FileInfo
         ' Checked here because reading FullName on Nothing would throw NullReferenceException
         ' instead.

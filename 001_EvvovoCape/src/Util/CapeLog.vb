@@ -186,7 +186,7 @@ Public NotInheritable Class CapeLog
         End If
         ' This returns the first FileAppender anywhere in the repository, not necessarily one
         ' attached to this logger. Returns Nothing if there is none.
-        For Each appender In log.Logger.Repository.GetAppenders()
+        For Each appender As log4net.Appender.IAppender In log.Logger.Repository.GetAppenders()
             Dim fileAppender As log4net.Appender.FileAppender = TryCast(appender, log4net.Appender.FileAppender)
             If fileAppender IsNot Nothing Then
                 Return fileAppender.File

@@ -78,7 +78,7 @@ Namespace Util.Tasks
             MyBase.New(maxThreads)
         End Sub
 
-        Public Sub AddTask(ByVal action As Action(Of T), ByVal args As T)
+        Public Overloads Sub AddTask(ByVal action As Action(Of T), ByVal args As T)
             Dim tp As New TaskParams(action, args)
             ' The typed action and its argument are packed into one object, so they can travel
             ' through the Object state overload.

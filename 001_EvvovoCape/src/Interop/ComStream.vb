@@ -35,8 +35,8 @@ Namespace Interop
 
 			Dim bytesRead As Integer = 0
 			' The COM call writes the byte count into a pinned boxed Integer so the address stays
-			' fixed. The count must be read back from the box, because bytesRead is a separate
-			' copy.
+			' fixed. The count must be read back from the pinned box (h.Target): bytesRead is a
+			' separate copy, and VB passes a copy of a boxed value on to Alloc.
 			Dim bytesReadObj As Object = bytesRead
 			Dim h As Runtime.InteropServices.GCHandle
 			Try
@@ -49,11 +49,11 @@ Namespace Interop
 					Dim temp() As Byte = New Byte(count - 1) {}
 
 					Me.Stream.Read(temp, count, pBytesRead)
-					bytesRead = CInt(bytesReadObj)
+					bytesRead = CInt(h.Target)
 					Array.Copy(temp, 0, buffer, offset, bytesRead)
 				Else
 					Me.Stream.Read(buffer, count, pBytesRead)
-					bytesRead = CInt(bytesReadObj)
+					bytesRead = CInt(h.Target)
 				End If
 			Finally
 				If h.IsAllocated Then h.Free()
@@ -96,7 +96,7 @@ Namespace Interop
 				' The SeekOrigin values Begin, Current and End equal the IStream seek origins 0, 1
 				' and 2, so the cast passes them through unchanged.
 				Me.Stream.Seek(offset, CInt(origin), pNewPos)
-				newPos = CLng(newPosObj)
+				newPos = CLng(handle.Target)
 			Finally
 				If handle.IsAllocated Then handle.Free()
 			End Try

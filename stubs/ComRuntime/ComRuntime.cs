@@ -51,12 +51,6 @@ namespace ComRuntime
                 running[progId] = instance;
         }
 
-        public static void RevokeActiveObject(string progId)
-        {
-            lock (sync)
-                running.Remove(progId);
-        }
-
         // No object here holds a COM reference count: releasing one answers that none is left.
         private static bool Release(object o, ref int __result)
         {

@@ -1,14 +1,16 @@
 // Stand-in for the COM runtime, which Mono lacks: no COM objects exist here, Marshal.ReleaseComObject
 // and FinalReleaseComObject throw for other objects, and Marshal.GetActiveObject and
 // Type.GetTypeFromProgID are not implemented. Install() patches these four at run time.
-// It also mends Mono's SettingValueElement.Reset, which drops the value a user-level configuration
-// inherits from the .config file, so that settings read through user-level configurations work.
+// It also mends Mono's SettingValueElement, which drops the value a user-level configuration
+// inherits from the .config file (Reset) and a changed value when it is saved (Unmerge, HasValues), so that
+// settings read and saved through user-level configurations work.
 using System;
 using System.Collections.Generic;
 using System.Configuration;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.InteropServices;
+using System.Xml;
 using HarmonyLib;
 
 namespace ComRuntime
@@ -37,6 +39,12 @@ namespace ComRuntime
                     harmony.Patch(method, new HarmonyMethod(self.GetMethod("TypeFromProgID", BindingFlags.NonPublic | BindingFlags.Static)));
                 var reset = typeof(SettingValueElement).GetMethod("Reset", BindingFlags.NonPublic | BindingFlags.Instance);
                 harmony.Patch(reset, new HarmonyMethod(self.GetMethod("ResetSettingValue", BindingFlags.NonPublic | BindingFlags.Static)));
+                var unmerge = typeof(SettingValueElement).GetMethod("Unmerge", BindingFlags.NonPublic | BindingFlags.Instance);
+                harmony.Patch(unmerge, postfix: new HarmonyMethod(self.GetMethod("UnmergeSettingValue", BindingFlags.NonPublic | BindingFlags.Static)));
+                var elementUnmerge = typeof(ConfigurationElement).GetMethod("Unmerge", BindingFlags.NonPublic | BindingFlags.Instance);
+                harmony.Patch(elementUnmerge, postfix: new HarmonyMethod(self.GetMethod("UnmergeSetting", BindingFlags.NonPublic | BindingFlags.Static)));
+                var hasValues = typeof(ConfigurationElement).GetMethod("HasValues", BindingFlags.NonPublic | BindingFlags.Instance, null, new[] { typeof(ConfigurationElement), typeof(ConfigurationSaveMode) }, null);
+                harmony.Patch(hasValues, new HarmonyMethod(self.GetMethod("SettingValueHasValues", BindingFlags.NonPublic | BindingFlags.Static)));
                 installed = true;
             }
         }
@@ -85,11 +93,46 @@ namespace ComRuntime
             return false;
         }
 
-        // A setting value inherits the value of its parent element.
-        private static bool ResetSettingValue(SettingValueElement __instance, ConfigurationElement parentElement)
+        // A setting value inherits the value of its parent element, unmodified.
+        private static bool ResetSettingValue(ConfigurationElement parentElement, ref XmlNode ___node, ref XmlNode ___original)
         {
             var parent = parentElement as SettingValueElement;
-            __instance.ValueXml = parent == null || parent.ValueXml == null ? null : parent.ValueXml.CloneNode(true);
+            ___node = parent == null || parent.ValueXml == null ? null : parent.ValueXml.CloneNode(true);
+            ___original = ___node;
+            return false;
+        }
+
+        // A value that differs from its parent's is kept for saving.
+        private static void UnmergeSettingValue(ConfigurationElement sourceElement, ConfigurationElement parentElement, ref XmlNode ___node)
+        {
+            var source = sourceElement as SettingValueElement;
+            var parent = parentElement as SettingValueElement;
+            if (source != null && source.ValueXml != null
+                && (parent == null || parent.ValueXml == null || parent.ValueXml.OuterXml != source.ValueXml.OuterXml))
+                ___node = source.ValueXml;
+        }
+
+        // A saved setting keeps its name and format, which identify it in the file.
+        private static void UnmergeSetting(ConfigurationElement __instance, ConfigurationElement sourceElement)
+        {
+            var setting = __instance as SettingElement;
+            var source = sourceElement as SettingElement;
+            if (setting != null && source != null)
+            {
+                setting.Name = source.Name;
+                setting.SerializeAs = source.SerializeAs;
+            }
+        }
+
+        // A setting value has something to save when it differs from its parent's.
+        private static bool SettingValueHasValues(ConfigurationElement __instance, ConfigurationElement parent, ref bool __result)
+        {
+            var element = __instance as SettingValueElement;
+            if (element == null)
+                return true;
+            var parentValue = parent as SettingValueElement;
+            __result = element.ValueXml != null
+                && (parentValue == null || parentValue.ValueXml == null || parentValue.ValueXml.OuterXml != element.ValueXml.OuterXml);
             return false;
         }
 

@@ -30,7 +30,7 @@ End Class
 Public Class SettingsTest
 
     <Fact>
-    Public Sub LibrarySettingsComeFromTheConfigAndTheOldUserFile()
+    Public Sub LibrarySettingsComeFromTheOldFileThenFromTheSavedUserFile()
         Dim oldFile As String = CapeXmlFileSettingsPaths.GetSettingsProviderPaths(GetType(SettingsTest).Assembly).LocalUserSettingsPath
         Directory.CreateDirectory(Path.GetDirectoryName(oldFile))
         File.WriteAllText(oldFile, "<settings><user><item name=""Folder"">old-folder</item></user></settings>")
@@ -39,6 +39,10 @@ Public Class SettingsTest
             Dim settings As New LibrarySettings()
             Assert.Equal("from-config", settings.Server)
             Assert.Equal("old-folder", settings.Folder)
+            settings.Folder = "new-folder"
+            settings.Save()
+            Assert.False(LibrarySettingsProvider.RequiresXmlFallback(GetType(SettingsTest).Assembly))
+            Assert.Equal("new-folder", New LibrarySettings().Folder)
         Finally
             Directory.Delete(Path.GetDirectoryName(oldFile), True)
             Dim roaming As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "CAPE.NET\Config")

@@ -50,3 +50,65 @@ Public Class SettingsTest
         End Try
     End Sub
 End Class
+
+Public Class TestRegistrySettingsProvider
+    Inherits RegistrySettingsProvider
+
+    Protected Overrides ReadOnly Property RegistrySubKey As String
+        Get
+            Return "Software\EvvovoCapeTest"
+        End Get
+    End Property
+End Class
+
+<SettingsProvider(GetType(TestRegistrySettingsProvider))>
+Public NotInheritable Class RegistrySettings
+    Inherits ApplicationSettingsBase
+
+    <ApplicationScopedSetting, DefaultSettingValue("none")>
+    Public ReadOnly Property ServerX64 As String
+        Get
+            Return CStr(Me("ServerX64"))
+        End Get
+    End Property
+
+    <UserScopedSetting, DefaultSettingValue("unset")>
+    Public Property Folder As String
+        Get
+            Return CStr(Me("Folder"))
+        End Get
+        Set(value As String)
+            Me("Folder") = value
+        End Set
+    End Property
+End Class
+
+Public Class RegistrySettingsTest
+
+    <Fact>
+    Public Sub SettingsAreReadFromAndSavedToTheRegistry()
+        Try
+            Dim fresh As New RegistrySettings()
+            Assert.Equal("none", fresh.ServerX64)
+            Assert.Equal("unset", fresh.Folder)
+
+            Using hkLM = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64),
+                  key = hkLM.CreateSubKey("Software\EvvovoCapeTest")
+                key.SetValue("Server", "machine-server")
+            End Using
+            Dim settings As New RegistrySettings()
+            Assert.Equal("machine-server", settings.ServerX64)
+            settings.Folder = "/data"
+            settings.Save()
+            Assert.Equal("/data", New RegistrySettings().Folder)
+            Using key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\EvvovoCapeTest")
+                Assert.Equal("/data", key.GetValue("Folder"))
+            End Using
+        Finally
+            Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\EvvovoCapeTest", False)
+            Using hkLM = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)
+                hkLM.DeleteSubKeyTree("Software\EvvovoCapeTest", False)
+            End Using
+        End Try
+    End Sub
+End Class

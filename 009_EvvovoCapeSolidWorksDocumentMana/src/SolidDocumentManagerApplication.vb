@@ -1,6 +1,6 @@
 Imports System.Drawing
 Imports System.IO
-Imports Evvovo.Cape.Common.Forms.Interop
+Imports Evvovo.Cape.Forms.Interop
 Imports SwDmApp = SolidWorks.Interop.swdocumentmgr
 
 ''' <summary>

@@ -62,4 +62,8 @@ Public Enum ModifyRequirements
     ''' User changes the active document.
     ''' </summary>
     ActivateDocument = 4096
+    ''' <summary>
+    ''' Needs the running SolidWorks only, no document.
+    ''' </summary>
+    SolidWorks = 8192
 End Enum

@@ -555,7 +555,7 @@ Public Class SolidApplication
 
     Public Function GetDependencies(ByVal forPath As String, ByVal topLevelOnly As Boolean) As StringCollection
         If Not File.Exists(forPath) Then
-            Throw New IO.FileNotFoundException("File not found", forPath)
+            Throw New System.IO.FileNotFoundException("File not found", forPath)
         End If
 
         Dim content As New StringCollection()

@@ -10,7 +10,7 @@ Imports sw = SolidWorks.Interop.sldworks
 ''' <seealso cref="SolidPart"/>
 ''' <seealso cref="SolidAssembly"/>
 ''' <seealso cref="SolidDrawing"/>
-<DebuggerDisplay("{" & NameOf(Title) & ",nq} ({" & NameOf(Path) & "})")>
+<DebuggerDisplay("{" & NameOf(SolidDocument.Title) & ",nq} ({" & NameOf(SolidDocument.Path) & "})")>
 Public MustInherit Class SolidDocument
     Implements IDisposable, ISolidPreferenceHandler, IEquatable(Of SolidDocument)
 
@@ -786,26 +786,26 @@ Public MustInherit Class SolidDocument
     ''' <summary>
     ''' Occurs just before a model document is saved.
     ''' </summary>
-    Public Event FileSaving As EventHandler(Of FileSaveEventArgs)
+    Public Event FileSaving As EventHandler(Of Managed.Events.DocumentSavingEventArgs)
 
     ''' <summary>
     ''' Raises the <see cref="FileSaving"/> event.
     ''' </summary>
-    ''' <param name="e">A <see cref="FileSaveEventArgs" /> that contains the event data.</param>
-    Protected Overridable Sub OnFileSaving(e As FileSaveEventArgs)
+    ''' <param name="e">A <see cref="Managed.Events.DocumentSavingEventArgs" /> that contains the event data.</param>
+    Protected Overridable Sub OnFileSaving(e As Managed.Events.DocumentSavingEventArgs)
         RaiseEvent FileSaving(Me, e)
     End Sub
 
     ''' <summary>
     ''' Occurs just after a model document is saved.
     ''' </summary>
-    Public Event FileSaved As EventHandler(Of AfterFileSaveEventArgs)
+    Public Event FileSaved As EventHandler(Of Managed.Events.DocumentSavedEventArgs)
 
     ''' <summary>
     ''' Raises the <see cref="FileSaved"/> event.
     ''' </summary>
-    ''' <param name="e">A <see cref="AfterFileSaveEventArgs" /> that contains the event data.</param>
-    Protected Overridable Sub OnFileSaved(e As AfterFileSaveEventArgs)
+    ''' <param name="e">A <see cref="Managed.Events.DocumentSavedEventArgs" /> that contains the event data.</param>
+    Protected Overridable Sub OnFileSaved(e As Managed.Events.DocumentSavedEventArgs)
         RaiseEvent FileSaved(Me, e)
     End Sub
 

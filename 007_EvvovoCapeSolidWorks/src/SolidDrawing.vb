@@ -86,7 +86,7 @@ Public Class SolidDrawing
     End Function
 
     Private Function _drawing_FileSaveAsNotify2(FileName As String) As Integer Handles _drawing.FileSaveAsNotify2
-        Dim args As New FileSaveEventArgs(FileName, True)
+        Dim args As New Managed.Events.DocumentSavingEventArgs(FileName, True)
         OnFileSaving(args)
 
         ' A handler may change args.Path. The new name is then handed to SolidWorks and 1 is
@@ -101,7 +101,7 @@ Public Class SolidDrawing
 
     Private Function _drawing_FileSaveNotify(FileName As String) As Integer Handles _drawing.FileSaveNotify
         ' For a plain save, a path changed by a handler is not applied.
-        OnFileSaving(New FileSaveEventArgs(FileName, False))
+        OnFileSaving(New Managed.Events.DocumentSavingEventArgs(FileName, False))
         Return 0
     End Function
 
@@ -111,7 +111,7 @@ Public Class SolidDrawing
     End Function
 
     Private Function _drawing_FileSavePostNotify(saveType As Integer, FileName As String) As Integer Handles _drawing.FileSavePostNotify
-        OnFileSaved(New AfterFileSaveEventArgs(FileName, CType(saveType, swFileSaveTypes_e)))
+        OnFileSaved(New Managed.Events.DocumentSavedEventArgs(CType(saveType, swFileSaveTypes_e), FileName))
         Return 0
     End Function
 

@@ -98,7 +98,7 @@ Public Class SolidPart
 
         ' When s is within 1e-6 of zero, beta is about ±90° and alpha and gamma cannot be
         ' separated. Alpha is then fixed at 0 and gamma is taken from elements 4 and 5.
-        If Not MathUtils.Equals(s, 0, 0.000001) Then
+        If Not Cape.Util.MathUtils.NumberEquals(s, 0, 0.000001) Then
             bodyAlpha = Math.Atan2(arrData(3), arrData(0))
             bodyGamma = Math.Atan2(arrData(7), arrData(8))
         Else
@@ -140,7 +140,7 @@ Public Class SolidPart
     End Function
 
     Private Function _part_FileSaveAsNotify2(FileName As String) As Integer Handles _part.FileSaveAsNotify2
-        Dim args As New FileSaveEventArgs(FileName, True)
+        Dim args As New Managed.Events.DocumentSavingEventArgs(FileName, True)
         OnFileSaving(args)
 
         ' A handler may change args.Path. The new name is then handed to SolidWorks and 1 is
@@ -155,7 +155,7 @@ Public Class SolidPart
 
     Private Function _part_FileSaveNotify(FileName As String) As Integer Handles _part.FileSaveNotify
         ' For a plain save, a path changed by a handler is not applied.
-        OnFileSaving(New FileSaveEventArgs(FileName, False))
+        OnFileSaving(New Managed.Events.DocumentSavingEventArgs(FileName, False))
         Return 0
     End Function
 
@@ -165,7 +165,7 @@ Public Class SolidPart
     End Function
 
     Private Function _part_FileSavePostNotify(saveType As Integer, FileName As String) As Integer Handles _part.FileSavePostNotify
-        OnFileSaved(New AfterFileSaveEventArgs(FileName, CType(saveType, swFileSaveTypes_e)))
+        OnFileSaved(New Managed.Events.DocumentSavedEventArgs(CType(saveType, swFileSaveTypes_e), FileName))
         Return 0
     End Function
 

@@ -241,6 +241,56 @@ Partial Public Class SolidSelection
         Return SelectObject(toSelect, appendSelection, -1)
     End Function
 
+    ''' <summary>
+    ''' Selects an object of any of the kinds that the typed overloads take.
+    ''' </summary>
+    ''' <exception cref="ArgumentException"><paramref name="toSelect"/> is of no such kind.</exception>
+    Public Function SelectObject(ByVal toSelect As Object, ByVal appendSelection As Boolean, ByVal selectionMark As Integer) As Boolean
+        If toSelect Is Nothing Then Throw New ArgumentNullException(NameOf(toSelect))
+        If TypeOf toSelect Is IDisplayDimension Then Return SelectObject(DirectCast(toSelect, IDisplayDimension), appendSelection, selectionMark)
+        If TypeOf toSelect Is IComponent2 Then Return SelectObject(DirectCast(toSelect, IComponent2), appendSelection, selectionMark)
+        If TypeOf toSelect Is IFeature Then Return SelectObject(DirectCast(toSelect, IFeature), appendSelection, selectionMark)
+        If TypeOf toSelect Is ISketchSegment Then Return SelectObject(DirectCast(toSelect, ISketchSegment), appendSelection, selectionMark)
+        If TypeOf toSelect Is ISketchPoint Then Return SelectObject(DirectCast(toSelect, ISketchPoint), appendSelection, selectionMark)
+        If TypeOf toSelect Is IAnnotation Then Return SelectObject(DirectCast(toSelect, IAnnotation), appendSelection, selectionMark)
+        If TypeOf toSelect Is IView Then Return SelectObject(DirectCast(toSelect, IView), appendSelection, selectionMark)
+        If TypeOf toSelect Is ISheet Then Return SelectObject(DirectCast(toSelect, ISheet), appendSelection, selectionMark)
+        If TypeOf toSelect Is IBreakLine Then Return SelectObject(DirectCast(toSelect, IBreakLine), appendSelection, selectionMark)
+        If TypeOf toSelect Is ISilhouetteEdge Then Return SelectObject(DirectCast(toSelect, ISilhouetteEdge), appendSelection, selectionMark)
+        If TypeOf toSelect Is IEntity Then Return SelectObject(DirectCast(toSelect, IEntity), appendSelection, selectionMark)
+        Throw New ArgumentException("The object cannot be selected.", NameOf(toSelect))
+    End Function
+
+    ''' <summary>
+    ''' Selects a face, edge or vertex with the given mark.
+    ''' </summary>
+    Public Function SelectObject(ByVal toSelect As IEntity, ByVal appendSelection As Boolean, ByVal selectionMark As Integer) As Boolean
+        If toSelect Is Nothing Then Throw New ArgumentNullException(NameOf(toSelect))
+        Dim selectionData As SelectData = _selectionManager.CreateSelectData()
+        selectionData.Mark = selectionMark
+        Dim result As Boolean = toSelect.Select4(appendSelection, selectionData)
+        Marshal.ReleaseComObject(selectionData)
+        Return result
+    End Function
+
+    Public Function SelectObject(ByVal toSelect As IBreakLine, ByVal appendSelection As Boolean, ByVal selectionMark As Integer) As Boolean
+        If toSelect Is Nothing Then Throw New ArgumentNullException(NameOf(toSelect))
+        Dim selectionData As SelectData = _selectionManager.CreateSelectData()
+        selectionData.Mark = selectionMark
+        Dim result As Boolean = toSelect.Select(appendSelection, selectionData)
+        Marshal.ReleaseComObject(selectionData)
+        Return result
+    End Function
+
+    Public Function SelectObject(ByVal toSelect As ISilhouetteEdge, ByVal appendSelection As Boolean, ByVal selectionMark As Integer) As Boolean
+        If toSelect Is Nothing Then Throw New ArgumentNullException(NameOf(toSelect))
+        Dim selectionData As SelectData = _selectionManager.CreateSelectData()
+        selectionData.Mark = selectionMark
+        Dim result As Boolean = toSelect.Select2(appendSelection, selectionData)
+        Marshal.ReleaseComObject(selectionData)
+        Return result
+    End Function
+
     Public Function SelectObject(ByVal toSelect As IDisplayDimension, ByVal appendSelection As Boolean) As Boolean
         Return Me.SelectObject(toSelect, appendSelection, -1)
     End Function

@@ -46,11 +46,11 @@ Public Class SolidWorksSaveException
     End Sub
 
     Public Sub New(savePath As String)
-        MyBase.New(String.Format(CultureInfo.CurrentUICulture, My.Resources.ExceptionSaveSourceTarget, savePath))
+        MyBase.New(String.Format(CultureInfo.CurrentUICulture, My.Resources.ExceptionSaveTargetOnly, savePath))
     End Sub
 
     Public Sub New(savePath As String, innerException As Exception)
-        MyBase.New(String.Format(CultureInfo.CurrentUICulture, My.Resources.ExceptionSaveSourceTarget, savePath), innerException)
+        MyBase.New(String.Format(CultureInfo.CurrentUICulture, My.Resources.ExceptionSaveTargetOnly, savePath), innerException)
     End Sub
 
     ''' <summary>

@@ -1,6 +1,6 @@
 Imports System
 Imports System.Collections.Generic
-Imports Evvovo.Cape.Util
+Imports Evvovo.Cape.Common.Collections
 
 Namespace Managed
 Friend NotInheritable Class DocumentDictionary

@@ -74,5 +74,10 @@ Public Interface ISWApplication
     ''' document is now active.
     ''' </summary>
     Event ActiveDocumentChanged As EventHandler(Of EventArgs)
+
+    ''' <summary>
+    ''' Occurs after SolidWorks opened a document.
+    ''' </summary>
+    Event DocumentOpened As EventHandler(Of Events.DocumentOpenedEventArgs)
 End Interface
 End Namespace

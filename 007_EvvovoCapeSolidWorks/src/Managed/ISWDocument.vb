@@ -53,6 +53,16 @@ Public Interface ISWDocument
     ''' <summary>
     ''' Handlers receive empty EventArgs, so any document detail must come from the sender.
     ''' </summary>
+    ''' <summary>
+    ''' Occurs when the document was modified.
+    ''' </summary>
+    Event Modified As EventHandler(Of EventArgs)
+
+    ''' <summary>
+    ''' Occurs before the document is saved; a handler may redirect a SaveAs or take over the save.
+    ''' </summary>
+    Event Saving As EventHandler(Of Events.DocumentSavingEventArgs)
+
     Event Disposing As EventHandler(Of EventArgs)
     Event Disposed As EventHandler(Of EventArgs)
 End Interface

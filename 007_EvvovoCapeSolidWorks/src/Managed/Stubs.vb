@@ -303,7 +303,7 @@ Namespace Managed
         ''' <summary>
         ''' Occurs when a document was opened in SolidWorks
         ''' </summary>
-        Public Custom Event DocumentOpened As EventHandler(Of DocumentOpenedEventArgs)
+        Public Custom Event DocumentOpened As EventHandler(Of DocumentOpenedEventArgs) Implements ISWApplication.DocumentOpened
             AddHandler(value As EventHandler(Of DocumentOpenedEventArgs))
                 _eventHandlers.AddHandler("DocumentOpened", value)
             End AddHandler

@@ -23,7 +23,7 @@ Namespace Util
             _props = props
         End Sub
 
-        Public Property Item(name As String) As Object Implements INamedDataRecord.Item
+        Public Property Item(name As String) As Object Implements INamedDataRecord.Item, IUpdatableNamedDataRecord.Item
             Get
                 Return Me.GetValue(name)
             End Get

@@ -67,7 +67,7 @@ Public Class SolidDirectoryEnumerator : Implements IEnumerator(Of SolidDocument)
         Me._swApp = swApp
         ' A pattern with a three-character extension also matches longer extensions that start
         ' with it, so .sldprt, .sldasm and .slddrw files are returned.
-        Me._files = IO.Directory.GetFiles(directory, "*.sld", If(includeSubdirectories, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly))
+        Me._files = System.IO.Directory.GetFiles(directory, "*.sld", If(includeSubdirectories, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly))
 
         If documentTypes IsNot Nothing AndAlso documentTypes.Length > 0 Then
             Me._documentTypes = documentTypes
@@ -112,7 +112,7 @@ Public Class SolidDirectoryEnumerator : Implements IEnumerator(Of SolidDocument)
     Protected Overridable Function HandlesPath(path As String) As Boolean
         ' File names starting with ~ are skipped. The type is taken from the path, before any file
         ' is opened.
-        Return Not IO.Path.GetFileName(path).StartsWith("~") AndAlso Me._documentTypes.Contains(SolidDocument.GetDocumentType(path))
+        Return Not System.IO.Path.GetFileName(path).StartsWith("~") AndAlso Me._documentTypes.Contains(SolidDocument.GetDocumentType(path))
     End Function
 
     ''' <summary>

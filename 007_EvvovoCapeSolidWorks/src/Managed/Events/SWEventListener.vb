@@ -17,6 +17,7 @@ Namespace Managed.Events
 
         Protected Sub New(app As ISWApplication)
             _swApp = app
+            AttachEvents()
         End Sub
 
         Protected MustOverride Sub AttachEvents()

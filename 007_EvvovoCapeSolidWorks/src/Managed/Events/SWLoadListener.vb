@@ -24,5 +24,14 @@ Namespace Managed.Events
             End If
             Return 0
         End Function
+        Protected Overrides Sub AttachEvents()
+            AddHandler Application.Swx.DocumentLoadNotify2, AddressOf DocumentLoadHandler
+        End Sub
+
+        Protected Overrides Sub DettachEvents()
+            If Application.Swx IsNot Nothing Then
+                RemoveHandler Application.Swx.DocumentLoadNotify2, AddressOf DocumentLoadHandler
+            End If
+        End Sub
     End Class
 End Namespace

@@ -43,5 +43,16 @@ Namespace Managed.Events
             End If
             Return 0
         End Function
+        Protected Overrides Sub AttachEvents()
+            AddHandler Application.Swx.FileOpenPreNotify, AddressOf DocumentPreOpenHandler
+            AddHandler Application.Swx.FileOpenPostNotify, AddressOf DocumentOpenHandler
+        End Sub
+
+        Protected Overrides Sub DettachEvents()
+            If Application.Swx IsNot Nothing Then
+                RemoveHandler Application.Swx.FileOpenPreNotify, AddressOf DocumentPreOpenHandler
+                RemoveHandler Application.Swx.FileOpenPostNotify, AddressOf DocumentOpenHandler
+            End If
+        End Sub
     End Class
 End Namespace

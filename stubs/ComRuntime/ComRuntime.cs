@@ -59,6 +59,15 @@ namespace ComRuntime
                 running[progId] = instance;
         }
 
+        /// <summary>
+        /// Withdraws the running object of <paramref name="progId"/>, as a COM server does when it ends.
+        /// </summary>
+        public static void RevokeActiveObject(string progId)
+        {
+            lock (sync)
+                running.Remove(progId);
+        }
+
         // No object here holds a COM reference count: releasing one answers that none is left.
         private static bool Release(object o, ref int __result)
         {

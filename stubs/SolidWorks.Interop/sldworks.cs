@@ -185,6 +185,7 @@ namespace SolidWorks.Interop.sldworks
 
     public interface IMathPoint
     {
+        object MultiplyTransform(object TransformObjIn);
         object ArrayData { get; set; }
         object Scale(double Scale);
     }
@@ -218,6 +219,7 @@ namespace SolidWorks.Interop.sldworks
 
     public interface IMathVector
     {
+        object MultiplyTransform(object TransformObjIn);
         object ArrayData { get; set; }
     }
 
@@ -448,6 +450,7 @@ namespace SolidWorks.Interop.sldworks
 
     public interface ISldWorks
     {
+        object GetMathUtility();
         object ActiveDoc { get; }
         object ActivateDoc2(string Name, bool Silent, ref int Errors);
         int CloseAndReopen(object Doc, int Option, out object NewDoc);

@@ -3,7 +3,8 @@
 // Type.GetTypeFromProgID are not implemented. Install() patches these four at run time.
 // It also mends Mono's SettingValueElement, which drops the value a user-level configuration
 // inherits from the .config file (Reset) and a changed value when it is saved (Unmerge, HasValues), so that
-// settings read and saved through user-level configurations work.
+// settings read and saved through user-level configurations work, and WindowsBase's
+// WeakEventManager, whose bookkeeping Mono leaves unimplemented (WeakEvents.cs).
 using System;
 using System.Collections.Generic;
 using System.Configuration;
@@ -45,6 +46,9 @@ namespace ComRuntime
                 harmony.Patch(elementUnmerge, postfix: new HarmonyMethod(self.GetMethod("UnmergeSetting", BindingFlags.NonPublic | BindingFlags.Static)));
                 var hasValues = typeof(ConfigurationElement).GetMethod("HasValues", BindingFlags.NonPublic | BindingFlags.Instance, null, new[] { typeof(ConfigurationElement), typeof(ConfigurationSaveMode) }, null);
                 harmony.Patch(hasValues, new HarmonyMethod(self.GetMethod("SettingValueHasValues", BindingFlags.NonPublic | BindingFlags.Static)));
+                foreach (var name in new[] { "GetCurrentManager", "SetCurrentManager", "ProtectedAddListener", "ProtectedRemoveListener", "Remove", "DeliverEvent" })
+                    harmony.Patch(typeof(System.Windows.WeakEventManager).GetMethod(name, BindingFlags.NonPublic | BindingFlags.Static | BindingFlags.Instance),
+                        new HarmonyMethod(typeof(WeakEvents).GetMethod(name, BindingFlags.NonPublic | BindingFlags.Static)));
                 installed = true;
             }
         }

@@ -106,6 +106,29 @@ Public Class SolidWorksTest
     End Sub
 
     <Fact>
+    Public Sub ManagedDocumentsFollowTheirModels()
+        Dim partPath As String = _sw.PathOf("managed.sldprt")
+        _app.CreateNewDocument(swDocumentTypes_e.swDocPART, partPath).Dispose()
+        Dim app As ISWApplication = SWApplication.Instance
+        Dim document = app.Open(partPath, False)
+        Assert.IsType(Of SWPart)(document)
+        Assert.Same(document, app.GetDocument(partPath))
+        Assert.Same(document, app.ActiveDocument)
+
+        AddHandler document.Saving, Sub(sender, e) e.SetFileName("redirected.sldprt")
+        document.Save(_sw.PathOf("requested.sldprt"), True)
+        Assert.True(File.Exists(_sw.PathOf("redirected.sldprt")))
+        Assert.False(File.Exists(_sw.PathOf("requested.sldprt")))
+
+        Dim disposed As Boolean
+        AddHandler document.Disposed, Sub(sender, e) disposed = True
+        document.Close()
+        Assert.True(disposed)
+        Assert.Null(app.GetDocument(partPath))
+        Assert.Throws(Of FileNotFoundException)(Function() app.Open(_sw.PathOf("none.sldprt"), True))
+    End Sub
+
+    <Fact>
     Public Sub TogglesPreferencesAndTheFeatureTree()
         _app.ToggleOpenDocumentsVisible(False, swDocumentTypes_e.swDocPART)
         Dim hidden = _app.CreateNewDocument(swDocumentTypes_e.swDocPART)

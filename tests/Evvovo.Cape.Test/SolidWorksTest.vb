@@ -58,6 +58,18 @@ Public Class SolidWorksTest
         Assert.Equal(New Size(800, 768), _app.Size)
         Assert.Equal(New Point(0, 0), _app.Location)
         Assert.Equal("en-GB", _app.GetCulture().Name)
+        Dim shown As String = Nothing
+        Dim closer As New Timer With {.Interval = 100}
+        AddHandler closer.Tick, Sub()
+                                    For Each form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name.Contains("MessageBox")).ToList()
+                                        shown = form.Text
+                                        form.Close()
+                                        closer.Stop()
+                                    Next
+                                End Sub
+        closer.Start()
+        _app.MessageBox("Hello")
+        Assert.Equal("SolidWorks", shown)
 
         Dim other = SolidApplication.CreateInstance()
         Assert.IsType(Of SldWorksClass)(other.SldWorks)

@@ -21,6 +21,12 @@ namespace SolidWorks.Interop.sldworks
         public readonly List<ComponentData> Components = new List<ComponentData>();
         // (configuration, name) -> (type, value); configuration "" holds the document's own.
         public readonly List<PropertyData> Properties = new List<PropertyData>();
+        // Drawing sheets: name -> paper size.
+        public readonly List<KeyValuePair<string, int>> Sheets = new List<KeyValuePair<string, int>>();
+        // Preview pictures: format ("png" or "bmp") -> bytes.
+        public readonly Dictionary<string, byte[]> Previews = new Dictionary<string, byte[]>();
+        // The version of the SolidWorks that saved the file.
+        public int Version;
 
         public static swDocumentTypes_e TypeOfExtension(string path)
         {
@@ -70,6 +76,15 @@ namespace SolidWorks.Interop.sldworks
                     case "Property":
                         file.Properties.Add(new PropertyData(parts[0], parts[1], int.Parse(parts[2], CultureInfo.InvariantCulture), parts[3]));
                         break;
+                    case "Sheet":
+                        file.Sheets.Add(new KeyValuePair<string, int>(parts[0], int.Parse(parts[1], CultureInfo.InvariantCulture)));
+                        break;
+                    case "Preview":
+                        file.Previews[parts[0]] = Convert.FromBase64String(parts[1]);
+                        break;
+                    case "Version":
+                        file.Version = int.Parse(parts[0], CultureInfo.InvariantCulture);
+                        break;
                 }
             }
             return file;
@@ -77,11 +92,13 @@ namespace SolidWorks.Interop.sldworks
 
         public void Write(string path)
         {
-            var lines = new List<string> { Header, "Type: " + Type };
+            var lines = new List<string> { Header, "Type: " + Type, "Version: " + Version.ToString(CultureInfo.InvariantCulture) };
             lines.AddRange(Configurations.Select(c => "Configuration: " + c));
             lines.AddRange(Features.Select(f => "Feature: " + f.Name + "|" + f.TypeName + "|" + f.Parameters));
             lines.AddRange(Components.Select(c => "Component: " + c.FileName + "|" + string.Join(",", c.Transform.Select(v => v.ToString("R", CultureInfo.InvariantCulture)))));
             lines.AddRange(Properties.Select(p => "Property: " + p.Configuration + "|" + p.Name + "|" + p.Type.ToString(CultureInfo.InvariantCulture) + "|" + p.Value));
+            lines.AddRange(Sheets.Select(p => "Sheet: " + p.Key + "|" + p.Value.ToString(CultureInfo.InvariantCulture)));
+            lines.AddRange(Previews.Select(p => "Preview: " + p.Key + "|" + Convert.ToBase64String(p.Value)));
             File.WriteAllLines(path, lines);
         }
     }

@@ -73,14 +73,33 @@ namespace SolidWorks.Interop.sldworks
         {
         }
 
+        // The version that this stand-in writes into the files it saves.
+        internal const int SavedVersion = 1;
+
         internal DocumentFile ToFile()
         {
-            var content = new DocumentFile { Type = DocumentType };
+            var content = new DocumentFile { Type = DocumentType, Version = SavedVersion };
+            content.Previews["png"] = RenderPreview();
             content.Configurations.AddRange(Configurations.Select(c => c.Name));
             content.Features.AddRange(Features.Select(f => new FeatureData(f.Name, f.TypeName, f.Parameters)));
             content.Properties.AddRange(Properties);
             SaveComponents(content);
             return content;
+        }
+
+        // A preview picture of the feature tree: one bar per feature.
+        private byte[] RenderPreview()
+        {
+            using (var bitmap = new System.Drawing.Bitmap(64, 64))
+            using (var graphics = System.Drawing.Graphics.FromImage(bitmap))
+            using (var stream = new MemoryStream())
+            {
+                graphics.Clear(System.Drawing.Color.White);
+                for (int i = 0; i < Features.Count && i < 12; i++)
+                    graphics.FillRectangle(System.Drawing.Brushes.SteelBlue, 4, 4 + i * 5, 8 + Features[i].Name.Length * 2, 3);
+                bitmap.Save(stream, System.Drawing.Imaging.ImageFormat.Png);
+                return stream.ToArray();
+            }
         }
 
         internal bool Matches(string name)

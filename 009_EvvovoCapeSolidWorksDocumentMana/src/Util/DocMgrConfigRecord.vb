@@ -26,7 +26,7 @@ Namespace Util
             _config = config
         End Sub
 
-        Public Property Item(name As String) As Object Implements INamedDataRecord.Item
+        Public Property Item(name As String) As Object Implements INamedDataRecord.Item, IUpdatableNamedDataRecord.Item
             Get
                 Return GetValue(name)
             End Get
@@ -157,7 +157,7 @@ Namespace Util
 
         ' Methods
 
-        Public Sub Save()
+        Public Sub Save() Implements IUpdatableNamedDataRecord.Save
             ' Saves the whole shared document, not only this configuration.
             _document.Save()
         End Sub

@@ -24,8 +24,8 @@ Public Class BxfFileReader
         _readerSettings.ValidationType = ValidationType.Schema
         ' Warnings are reported too, and key/unique identity constraints are enforced.
         _readerSettings.ValidationFlags = (XmlSchemaValidationFlags.ReportValidationWarnings Or XmlSchemaValidationFlags.ProcessIdentityConstraints)
-        For Each schema In _schemas.Value
-            _readerSettings.Schemas.Add(schema)
+        For Each xmlSchema In _schemas.Value
+            _readerSettings.Schemas.Add(xmlSchema)
         Next
         ' Because a handler is attached, validation problems do not throw. They are logged and
         ' added as messages while deserialization continues.

@@ -34,6 +34,11 @@ namespace SolidWorks.Interop.sldworks
             return TypeName;
         }
 
+        public object GetSpecificFeature2()
+        {
+            throw new NotSupportedException("Reference plane geometry is not in the stand-in yet.");
+        }
+
         public bool Select2(bool Append, int Mark)
         {
             int type = TypeName == "RefPlane" ? (int)swSelectType_e.swSelDATUMPLANES : (int)swSelectType_e.swSelBODYFEATURES;
@@ -175,6 +180,14 @@ namespace SolidWorks.Interop.sldworks
         public bool EnableFeatureTree { get; set; }
         public bool EnableFeatureTreeWindow { get; set; }
 
+        public object InsertRefPlane(int FirstConstraint, double FirstConstraintValue, int SecondConstraint, double SecondConstraintValue, int ThirdConstraint, double ThirdConstraintValue) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public Feature FeatureExtrusion3(bool Sd, bool Flip, bool Dir, int T1, int T2, double D1, double D2, bool Dchk1, bool Dchk2, bool Ddir1, bool Ddir2, double Dang1, double Dang2, bool OffsetReverse1, bool OffsetReverse2, bool TranslateSurface1, bool TranslateSurface2, bool Merge, bool UseFeatScope, bool UseAutoSelect, int T0, double StartOffset, bool FlipStartOffset) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public Feature FeatureCut3(bool Sd, bool Flip, bool Dir, int T1, int T2, double D1, double D2, bool Dchk1, bool Dchk2, bool Ddir1, bool Ddir2, double Dang1, double Dang2, bool OffsetReverse1, bool OffsetReverse2, bool TranslateSurface1, bool TranslateSurface2, bool NormalCut, bool UseFeatScope, bool UseAutoSelect, bool AssemblyFeatureScope, bool AutoSelectComponents, bool PropagateFeatureToParts, int T0, double StartOffset, bool FlipStartOffset) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public object FeatureFillet(int Options, double R1, int Ftyp, int OverflowType, object Radii, object SetBackDistances, object PointRadiusArray) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public Feature InsertCoordinateSystem(bool XFlipped, bool YFlipped, bool ZFlipped) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public Feature InsertCutSurface(bool Flip, int KeepPieceIndex, bool Reserved1, bool Reserved2, object Reserved3, out int Errors) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public Feature InsertFeatureChamfer(int Options, int ChamferType, double Width, double Angle, double OtherDist, double VertexChamDist1, double VertexChamDist2, double VertexChamDist3) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+
         public Feature InsertMoveCopyBody2(double TransX, double TransY, double TransZ, double TransDist, double RotPointX, double RotPointY, double RotPointZ, double RotAngleX, double RotAngleY, double RotAngleZ, bool BCopy, int NumCopies)
         {
             throw new NotSupportedException("Moving bodies is not in the stand-in.");
@@ -185,6 +198,14 @@ namespace SolidWorks.Interop.sldworks
     {
         public bool AddToDB { get; set; }
         public bool DisplayWhenAdded { get; set; } = true;
+
+        public object ActiveSketch { get { return null; } }
+        public SketchSegment CreateCircleByRadius(double XC, double YC, double Zc, double Radius) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public SketchPoint CreatePoint(double X, double Y, double Z) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public void InsertSketch(bool UpdateEditRebuild) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public void Insert3DSketch(bool UpdateEditRebuild) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public SketchSegment CreateLine(double X1, double Y1, double Z1, double X2, double Y2, double Z2) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        public object CreateCornerRectangle(double X1, double Y1, double Z1, double X2, double Y2, double Z2) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
 
         public int GetSketchBlockDefinitionCount() { return 0; }
         public object GetSketchBlockDefinitions() { return null; }

@@ -302,6 +302,16 @@ namespace SolidWorks.Interop.sldworks
         {
             view.Redraws++;
         }
+
+        public void EditSketch()
+        {
+            throw new NotSupportedException("Sketching is not in the stand-in yet.");
+        }
+
+        public void ViewZoomtofit2()
+        {
+            view.Redraws++;
+        }
         #endregion
 
         #region ModelDocExtension

@@ -83,6 +83,17 @@ namespace SolidWorks.Interop.sldworks
         {
             return new MathPointImpl(((MathTransformImpl)TransformObjIn).Apply(values, true));
         }
+
+        public object AddVector(object VectorObjIn)
+        {
+            var v = (double[])((IMathVector)VectorObjIn).ArrayData;
+            return new MathPointImpl(new[] { values[0] + v[0], values[1] + v[1], values[2] + v[2] });
+        }
+
+        public object ConvertToVector()
+        {
+            return new MathVectorImpl((double[])values.Clone());
+        }
     }
 
     internal sealed class MathVectorImpl : MathVector
@@ -103,6 +114,45 @@ namespace SolidWorks.Interop.sldworks
         public object MultiplyTransform(object TransformObjIn)
         {
             return new MathVectorImpl(((MathTransformImpl)TransformObjIn).Apply(values, false));
+        }
+
+        private static double[] Of(object vector)
+        {
+            return (double[])((IMathVector)vector).ArrayData;
+        }
+
+        public object Cross(object VectorObjIn)
+        {
+            var o = Of(VectorObjIn);
+            return new MathVectorImpl(new[] { values[1] * o[2] - values[2] * o[1], values[2] * o[0] - values[0] * o[2], values[0] * o[1] - values[1] * o[0] });
+        }
+
+        public double Dot(object VectorObjIn)
+        {
+            var o = Of(VectorObjIn);
+            return values[0] * o[0] + values[1] * o[1] + values[2] * o[2];
+        }
+
+        public double GetLength()
+        {
+            return Math.Sqrt(Dot(this));
+        }
+
+        public object Normalise()
+        {
+            double length = GetLength();
+            return length == 0 ? new MathVectorImpl((double[])values.Clone()) : (object)Scale(1 / length);
+        }
+
+        public object Scale(double Scale)
+        {
+            return new MathVectorImpl(new[] { values[0] * Scale, values[1] * Scale, values[2] * Scale });
+        }
+
+        public object Subtract(object VectorObjIn)
+        {
+            var o = Of(VectorObjIn);
+            return new MathVectorImpl(new[] { values[0] - o[0], values[1] - o[1], values[2] - o[2] });
         }
     }
 

@@ -38,6 +38,8 @@ namespace SolidWorks.Interop.sldworks
 
     public interface IBody2
     {
+        object GetFirstFace();
+        object GetEdges();
         bool Select2(bool Append, SelectData Data);
         string Name { get; }
     }
@@ -153,6 +155,7 @@ namespace SolidWorks.Interop.sldworks
 
     public interface IFeature
     {
+        object GetSpecificFeature2();
         object GetNextFeature();
         string GetTypeName2();
         bool Select2(bool Append, int Mark);
@@ -165,6 +168,13 @@ namespace SolidWorks.Interop.sldworks
 
     public interface IFeatureManager
     {
+        object InsertRefPlane(int FirstConstraint, double FirstConstraintValue, int SecondConstraint, double SecondConstraintValue, int ThirdConstraint, double ThirdConstraintValue);
+        Feature FeatureExtrusion3(bool Sd, bool Flip, bool Dir, int T1, int T2, double D1, double D2, bool Dchk1, bool Dchk2, bool Ddir1, bool Ddir2, double Dang1, double Dang2, bool OffsetReverse1, bool OffsetReverse2, bool TranslateSurface1, bool TranslateSurface2, bool Merge, bool UseFeatScope, bool UseAutoSelect, int T0, double StartOffset, bool FlipStartOffset);
+        Feature FeatureCut3(bool Sd, bool Flip, bool Dir, int T1, int T2, double D1, double D2, bool Dchk1, bool Dchk2, bool Ddir1, bool Ddir2, double Dang1, double Dang2, bool OffsetReverse1, bool OffsetReverse2, bool TranslateSurface1, bool TranslateSurface2, bool NormalCut, bool UseFeatScope, bool UseAutoSelect, bool AssemblyFeatureScope, bool AutoSelectComponents, bool PropagateFeatureToParts, int T0, double StartOffset, bool FlipStartOffset);
+        object FeatureFillet(int Options, double R1, int Ftyp, int OverflowType, object Radii, object SetBackDistances, object PointRadiusArray);
+        Feature InsertCoordinateSystem(bool XFlipped, bool YFlipped, bool ZFlipped);
+        Feature InsertCutSurface(bool Flip, int KeepPieceIndex, bool Reserved1, bool Reserved2, object Reserved3, out int Errors);
+        Feature InsertFeatureChamfer(int Options, int ChamferType, double Width, double Angle, double OtherDist, double VertexChamDist1, double VertexChamDist2, double VertexChamDist3);
         bool EnableFeatureTree { get; set; }
         bool EnableFeatureTreeWindow { get; set; }
         Feature InsertMoveCopyBody2(double TransX, double TransY, double TransZ, double TransDist, double RotPointX, double RotPointY, double RotPointZ, double RotAngleX, double RotAngleY, double RotAngleZ, bool BCopy, int NumCopies);
@@ -185,6 +195,8 @@ namespace SolidWorks.Interop.sldworks
 
     public interface IMathPoint
     {
+        object AddVector(object VectorObjIn);
+        object ConvertToVector();
         object MultiplyTransform(object TransformObjIn);
         object ArrayData { get; set; }
         object Scale(double Scale);
@@ -219,6 +231,12 @@ namespace SolidWorks.Interop.sldworks
 
     public interface IMathVector
     {
+        object Cross(object VectorObjIn);
+        double Dot(object VectorObjIn);
+        object Normalise();
+        object Scale(double Scale);
+        object Subtract(object VectorObjIn);
+        double GetLength();
         object MultiplyTransform(object TransformObjIn);
         object ArrayData { get; set; }
     }
@@ -229,6 +247,8 @@ namespace SolidWorks.Interop.sldworks
 
     public interface IModelDoc2
     {
+        void EditSketch();
+        void ViewZoomtofit2();
         object ActiveView { get; }
         object AddConfiguration3(string Name, string Comment, string AlternateName, int Options);
         void ClearSelection2(bool All);
@@ -415,6 +435,13 @@ namespace SolidWorks.Interop.sldworks
 
     public interface ISketchManager
     {
+        object ActiveSketch { get; }
+        SketchSegment CreateCircleByRadius(double XC, double YC, double Zc, double Radius);
+        SketchPoint CreatePoint(double X, double Y, double Z);
+        void InsertSketch(bool UpdateEditRebuild);
+        void Insert3DSketch(bool UpdateEditRebuild);
+        SketchSegment CreateLine(double X1, double Y1, double Z1, double X2, double Y2, double Z2);
+        object CreateCornerRectangle(double X1, double Y1, double Z1, double X2, double Y2, double Z2);
         bool AddToDB { get; set; }
         bool DisplayWhenAdded { get; set; }
         int GetSketchBlockDefinitionCount();
@@ -429,6 +456,7 @@ namespace SolidWorks.Interop.sldworks
 
     public interface ISketchPoint
     {
+        int Color { get; set; }
         bool Select4(bool Append, SelectData Data);
         double X { get; set; }
         double Y { get; set; }
@@ -559,6 +587,47 @@ namespace SolidWorks.Interop.sldworks
     }
 
     public interface View : IView
+    {
+    }
+
+    public interface ISketch
+    {
+        MathTransform ModelToSketchTransform { get; }
+    }
+
+    public interface Sketch : ISketch
+    {
+    }
+
+    public interface IEdge
+    {
+        object GetStartVertex();
+        object GetEndVertex();
+    }
+
+    public interface Edge : IEdge
+    {
+    }
+
+    public interface IRefPlane
+    {
+        object CornerPoints { get; }
+        MathTransform Transform { get; }
+    }
+
+    public interface RefPlane : IRefPlane
+    {
+    }
+
+    public interface IFace2
+    {
+        object GetNextFace();
+        object Normal { get; }
+        object GetClosestPointOn(double X, double Y, double Z);
+        object GetTessTriangles(bool NoConversion);
+    }
+
+    public interface Face2 : IFace2
     {
     }
 

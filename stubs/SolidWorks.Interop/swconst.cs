@@ -185,4 +185,6 @@ namespace SolidWorks.Interop.swconst
         swSelWELDBEADS3 = 147,
         swSelSUBSKETCHDEF = 154
     }
+
+    public enum swRefPlaneReferenceConstraints_e { swRefPlaneReferenceConstraint_Parallel = 1, swRefPlaneReferenceConstraint_Perpendicular = 2, swRefPlaneReferenceConstraint_Coincident = 4 }
 }

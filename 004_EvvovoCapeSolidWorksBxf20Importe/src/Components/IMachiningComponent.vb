@@ -9,7 +9,7 @@ Public Interface IMachiningComponent
     ''' Adds this machining to a group collector rather than applying it at once; edge may be
     ''' Nothing.
     ''' </summary>
-    Sub AddToCollector(ctx As ImportContext, collector As Machinings.MachiningGroupBuilder, edge As Machinings.BxfEdge?, transform As Global.SolidWorks.Interop.sldworks.IMathTransform)
+    Sub AddToCollector(ctx As ImportContext, collector As MachiningGroupBuilder, edge As Machinings.BxfEdge?, transform As Global.SolidWorks.Interop.sldworks.IMathTransform)
 
     ''' <summary>
     ''' Applies this machining directly to the given part.

@@ -24,7 +24,7 @@ Namespace Schema
 Public Class Component
     Inherits ReferenceableBXFObject
     Implements IImportableAndReferenceable, IMachiningHolder, IRelatedMachiningHolder, Components.IMachinable,
-               Snippet.ITemplate(Of Component)
+               Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.ITemplate(Of Component)
 
     <DebuggerBrowsable(DebuggerBrowsableState.Never)>
     Private machiningGroupLinksField As Collection(Of MachiningGroupLink)
@@ -337,7 +337,7 @@ Public Class Component
     ''' Builds a separate component for one variant. The scalar fields are copied, parameter objects
     ''' are added as they are, and only links matching the variant are realized through the solver.
     ''' </summary>
-    Public Function Realize(solver As Snippet.IFunctionResolver, [variant] As String) As Component Implements Snippet.ITemplate(Of Component).Realize
+    Public Function Realize(solver As Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.IFunctionResolver, [variant] As String) As Component Implements Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.ITemplate(Of Component).Realize
         Dim comp As New Component() With {.ComponentNumber = Me.ComponentNumber,
                                           .Description = Me.Description,
                                           .Id = Me.Id,
@@ -347,16 +347,16 @@ Public Class Component
             comp.Parameters.Add(para)
         Next
 
-        Snippet.SnippetUtils.RealizeAndAdd(Snippet.SnippetUtils.FilterForVariant(RelatedMachiningGroupLinks, [variant]),
+        Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.SnippetUtils.RealizeAndAdd(Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.SnippetUtils.FilterForVariant(RelatedMachiningGroupLinks, [variant]),
                                            solver, [variant], comp.RelatedMachiningGroupLinks)
 
-        Snippet.SnippetUtils.RealizeAndAdd(Snippet.SnippetUtils.FilterForVariant(RelatedMachiningLinks, [variant]),
+        Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.SnippetUtils.RealizeAndAdd(Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.SnippetUtils.FilterForVariant(RelatedMachiningLinks, [variant]),
                                            solver, [variant], comp.RelatedMachiningLinks)
 
-        Snippet.SnippetUtils.RealizeAndAdd(Snippet.SnippetUtils.FilterForVariant(Me.MachiningGroupLinks, [variant]),
+        Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.SnippetUtils.RealizeAndAdd(Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.SnippetUtils.FilterForVariant(Me.MachiningGroupLinks, [variant]),
                                            solver, [variant], comp.MachiningGroupLinks)
 
-        Snippet.SnippetUtils.RealizeAndAdd(Snippet.SnippetUtils.FilterForVariant(Me.MachiningLinks, [variant]),
+        Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.SnippetUtils.RealizeAndAdd(Global.Evvovo.Cape.SolidWorks.Bxf20.Importer.Snippet.SnippetUtils.FilterForVariant(Me.MachiningLinks, [variant]),
                                            solver, [variant], comp.MachiningLinks)
 
         Return comp

@@ -2,7 +2,7 @@ Imports System.Collections.ObjectModel
 Imports System.Xml.Serialization
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Components
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util
-Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util.ImportUtils
+Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.ImportUtils
 
 Namespace Schema
 

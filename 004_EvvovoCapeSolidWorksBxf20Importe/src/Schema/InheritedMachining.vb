@@ -1,5 +1,6 @@
 Imports System.Xml.Serialization
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Components
+Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util.Machinings
 Imports SolidWorks.Interop.sldworks
 

@@ -147,7 +147,7 @@ Namespace Schema
     Private Function GetAllParts() As IEnumerable(Of TransformableBXFObjectLink)
       ' Link order is cabinet groups, cabinets, containers, function units, then generic links.
       ' Child nodes are not in this list because CreateParts imports them separately.
-      Return CabinetGroupLinks.Concat(Of TransformableBXFObjectLink)(CabinetLinks).Concat(ContainerLinks).Concat(FunctionUnitLinks).Concat(Links)
+      Return Enumerable.Concat(Of TransformableBXFObjectLink)(CabinetGroupLinks, CabinetLinks).Concat(ContainerLinks).Concat(FunctionUnitLinks).Concat(Links)
     End Function
 
     <DebuggerBrowsable(DebuggerBrowsableState.Never)>

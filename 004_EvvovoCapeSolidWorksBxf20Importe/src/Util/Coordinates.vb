@@ -50,7 +50,7 @@ Public Structure Coordinates
         Me.Z = arrayData(2)
     End Sub
 
-    Public Function ToArray() As Double()
+    Public Function ToArray() As Double() Implements ISolidPoint.ToArray
         Return New Double() {X, Y, Z}
     End Function
 

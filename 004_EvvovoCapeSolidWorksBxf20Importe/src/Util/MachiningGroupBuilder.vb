@@ -102,7 +102,7 @@ Namespace Util
         ''' needs a public parameterless constructor for Activator.CreateInstance.
         ''' </summary>
         Private Shared Function CreateCollector(forType As Type) As IMachiningCollector
-            Dim mca = CType(Attribute.GetCustomAttribute(forType, GetType(MachiningCollectorAttribute)), MachiningCollectorAttribute)
+            Dim mca = CType(System.Attribute.GetCustomAttribute(forType, GetType(MachiningCollectorAttribute)), MachiningCollectorAttribute)
             If mca IsNot Nothing Then
                 Return CType(Activator.CreateInstance(mca.CollectorType), IMachiningCollector)
             End If

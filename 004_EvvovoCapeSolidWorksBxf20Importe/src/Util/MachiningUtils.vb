@@ -46,11 +46,11 @@ Namespace Util
         ''' Group links come before individual links.
         ''' </summary>
         Public Shared Function EnumerateRelatedMachiningLinks(machiningHolder As IRelatedMachiningHolder, dissolveGroups As Boolean) As IEnumerable(Of IMachiningLink)
-            Return machiningHolder.RelatedMachiningGroupLinks.Concat(Of IMachiningLink)(machiningHolder.RelatedMachiningLinks)
+            Return Enumerable.Concat(Of IMachiningLink)(machiningHolder.RelatedMachiningGroupLinks, machiningHolder.RelatedMachiningLinks)
         End Function
 
         Public Shared Function EnumerateMachiningLinks(machiningHolder As IMachiningHolder, dissolveGroups As Boolean) As IEnumerable(Of IMachiningLink)
-            Return machiningHolder.MachiningGroupLinks.Concat(Of IMachiningLink)(machiningHolder.MachiningLinks)
+            Return Enumerable.Concat(Of IMachiningLink)(machiningHolder.MachiningGroupLinks, machiningHolder.MachiningLinks)
         End Function
 
         ''' <summary>

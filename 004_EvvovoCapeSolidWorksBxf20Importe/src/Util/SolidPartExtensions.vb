@@ -1,3 +1,4 @@
+Imports System.Runtime.CompilerServices
 Imports System.Collections.Generic
 Imports System.Runtime.InteropServices
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util.Machinings
@@ -17,6 +18,7 @@ Namespace Util
         ''' <param name="orientation">The orientation to use when creating the sketch.</param>
         ''' <param name="outFlippedOrientation">On exit, indicates whether the orientation is flipped.</param>
         ''' <returns>The SolidWorks object.</returns>
+        <Extension()>
         Public Function CreateSketchFor(ByVal part As SolidPart, ByVal ctx As SwxContext, ByVal location As Coordinates, ByVal orientation As IMathVector, <Out> ByRef outFlippedOrientation As Boolean) As ISketch
             If ctx Is Nothing Then Throw New ArgumentNullException("ctx")
             If part Is Nothing Then Throw New ArgumentNullException("part")
@@ -59,6 +61,7 @@ Namespace Util
         ''' <summary>
         ''' Finds the face of the specified part which has the specified location and orientation.
         ''' </summary>
+        <Extension()>
         Public Function FindFace(ByVal part As SolidPart, ByVal location As Coordinates, ByVal orientation As IMathVector, <Out> ByRef outReverseOrientation As Boolean) As IFace2
             ' False includes hidden bodies. Only solid bodies are searched.
             Dim bodies As Object() = part.Part.GetBodies2(CInt(swBodyType_e.swSolidBody), False)
@@ -131,6 +134,7 @@ Namespace Util
         ''' <param name="ctx">The context.</param>
         ''' <param name="edge">The BXF edge to find.</param>
         ''' <returns>The <see cref="Edge"/>s that match.</returns>
+        <Extension()>
         Public Function FindEdges(ByVal part As SolidPart, ByVal ctx As ImportContext, ByVal edge As BxfTargetEdge) As IEnumerable(Of Edge)
             If ctx Is Nothing Then Throw New ArgumentNullException("ctx")
             If part Is Nothing Then Throw New ArgumentNullException("part")
@@ -143,6 +147,7 @@ Namespace Util
             Return FindEdges(part, ctx.BxfContext, mappedStartPoint, mappedEndPoint)
         End Function
 
+        <Extension()>
         Public Function CreateSketch(ByVal part As SolidPart, ByVal ctx As ImportContext, ByVal orientation As Coordinates, ByVal transform As IMathTransform, <Out> ByRef outFlippedOrientation As Boolean) As ISketch
             ' The sketch is anchored at the root point of the transform.
             Dim insertPoint As Coordinates = BxfMathUtils.GetRootPoint(ctx.BxfContext, transform)
@@ -152,6 +157,7 @@ Namespace Util
         ''' <summary>
         ''' Creates a sketch based upon the XYZ orientation which is transformed by the specified transformation.
         ''' </summary>
+        <Extension()>
         Public Function CreateSketch(ByVal part As SolidPart, ByVal ctx As ImportContext, ByVal insertPoint As Coordinates, ByVal orientation As Coordinates, ByVal transform As IMathTransform, <Out> ByRef outFlippedOrientation As Boolean) As ISketch
 
             ' The orientation is mapped into SolidWorks space, moved by the transform, then
@@ -170,6 +176,7 @@ Namespace Util
         ''' <summary>
         ''' Calculates the bounding box of the specified part.
         ''' </summary>
+        <Extension()>
         Public Function CalculateBoundingBox(ByVal part As SolidPart) As BoundingBox
             ' Nullable, so the first body seeds the box instead of being merged with a starting
             ' value.
@@ -257,6 +264,7 @@ Namespace Util
         ''' <param name="startPoint">The start point of the edge.</param>
         ''' <param name="endPoint">The end point of the edge.</param>
         ''' <returns>The <see cref="Edge"/> which matches or nothing if no edge was found.</returns>
+        <Extension()>
         Public Iterator Function FindEdges(ByVal part As SolidPart, ByVal ctx As SwxContext, ByVal startPoint As Coordinates, ByVal endPoint As Coordinates) As IEnumerable(Of Edge)
             ' Because this is an Iterator function, the argument check runs on the first MoveNext,
             ' not when the function is called.

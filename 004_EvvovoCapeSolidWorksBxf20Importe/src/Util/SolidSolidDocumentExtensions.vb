@@ -1,3 +1,4 @@
+Imports System.Runtime.CompilerServices
 Imports System.Collections.Generic
 Imports System.Globalization
 Imports System.Linq
@@ -18,6 +19,7 @@ Namespace Util
 
         Private ReadOnly _log As ILog = CapeLog.GetLogger(GetType(SolidSolidDocumentExtensions))
 
+        <Extension()>
         Public Sub CreateSketch(ByVal document As SolidSolidDocument)
             ' Create a new sketch as we need to use the previous face in importing the
             ' machining
@@ -59,6 +61,7 @@ Namespace Util
         ''' <param name="location">The location to match.</param>
         ''' <param name="flipPlane">On exit, indicates whether the returned plane needs to be flipped.</param>
         ''' <exception cref="SolidWorksException">If the plane could not be created.</exception>
+        <Extension()>
         Public Function GetOrCreatePlane(ByVal document As SolidSolidDocument, ByVal ctx As SwxContext, ByVal orientation As IMathVector, ByVal location As Coordinates, <Out> ByRef flipPlane As Boolean) As IFeature
             ' One point object serves every plane test and the plane creation. It is released only
             ' on the creation path.
@@ -113,6 +116,7 @@ Namespace Util
         ''' <param name="flipped">Whether to reverse the direction of the extrude.</param>
         ''' <returns>The extrude feature.</returns>
         ''' <exception cref="SolidWorksException">If the sketch has a length of zero.</exception>
+        <Extension()>
         Public Function ExtrudeActiveSketch(ByVal document As SolidSolidDocument, ByVal depth As Double, ByVal flipped As Boolean) As IFeature
             Dim featureMgr As IFeatureManager = document.Model.FeatureManager
             ' A negative depth becomes a positive depth in the opposite direction. For example,
@@ -147,6 +151,7 @@ Namespace Util
         ''' <param name="flipped">Whether to reverse the direction of the cut</param>
         ''' <returns>The cut feature.</returns>
         ''' <remarks>The sketch must be open in the part.</remarks>
+        <Extension()>
         Public Function CutActiveSketch(ByVal document As SolidSolidDocument, ByVal depth As Double, ByVal flipped As Boolean) As IFeature
             Dim featureMgr As IFeatureManager = document.Model.FeatureManager
 
@@ -174,6 +179,7 @@ Namespace Util
         ''' <summary>
         ''' Closes the active sketch, if there is one.
         ''' </summary>
+        <Extension()>
         Public Sub CloseActiveSketch(ByVal document As SolidSolidDocument)
             ' Now close the sketch.
             Dim mgr As ISketchManager = document.Model.SketchManager
@@ -188,6 +194,7 @@ Namespace Util
         End Sub
 
 
+        <Extension()>
         Public Sub CutBySurface(ByVal document As SolidSolidDocument, ByVal plane As IFeature, ByVal flipped As Boolean)
             If plane Is Nothing Then Throw New ArgumentNullException("plane")
 
@@ -243,6 +250,7 @@ Namespace Util
         ''' <remarks>
         ''' If one or more edges can't be selected or an error occurs, an error will be raised.
         ''' </remarks>
+        <Extension()>
         Public Sub CreateFillet(ByVal document As SolidSolidDocument, ByVal edges As IEnumerable(Of IEdge), ByVal radius As Double, Optional ByVal releaseEdges As Boolean = False)
 
             If Not SelectEdges(document, edges, releaseEdges) Then
@@ -267,6 +275,7 @@ Namespace Util
         ''' <remarks>
         ''' If one or more edges can't be selected or an error occurs, an error will be raised.
         ''' </remarks>
+        <Extension()>
         Public Sub CreateChamfer(ByVal document As SolidSolidDocument, ByVal edges As IEnumerable(Of Edge), ByVal distance As Double, Optional ByVal releaseEdges As Boolean = False)
             ' An equal-distance chamfer is made by passing the same distance twice.
             CreateChamfer(document, edges, distance, distance, releaseEdges)
@@ -281,6 +290,7 @@ Namespace Util
         ''' <remarks>
         ''' If one or more edges can't be selected or an error occurs, an error will be raised.
         ''' </remarks>
+        <Extension()>
         Public Sub CreateChamfer(ByVal document As SolidSolidDocument, ByVal edges As IEnumerable(Of Edge), ByVal distance1 As Double, ByVal distance2 As Double, Optional ByVal releaseEdges As Boolean = False)
 
             If Not SelectEdges(document, edges, releaseEdges) Then
@@ -300,6 +310,7 @@ Namespace Util
         ''' <summary>
         ''' Draws a corner rectangle using the sketch manager.
         ''' </summary>
+        <Extension()>
         Public Sub DrawCornerRectangle(ByVal part As SolidSolidDocument, ByVal pointA As IMathPoint, ByVal pointB As IMathPoint)
             Dim sketchManager As SketchManager = part.Model.SketchManager
             Dim sketch As Sketch = CType(sketchManager, ISketchManager).ActiveSketch
@@ -356,6 +367,7 @@ Namespace Util
             End If
         End Sub
 
+        <Extension()>
         Public Sub InsertBxfCoordinateSystem(ByVal document As SolidSolidDocument)
             Dim featureManager As FeatureManager = document.Model.FeatureManager
             Dim leftFace As Feature = document.GetPlane(StandardPlane.Right)

@@ -803,7 +803,7 @@ Namespace Util.Machinings
     ''' </summary>
     <AttributeUsage(AttributeTargets.Class, Inherited:=True)>
     Friend NotInheritable Class MachiningCollectorAttribute
-        Inherits Attribute
+        Inherits System.Attribute
 
         Private _collectorType As Type
 

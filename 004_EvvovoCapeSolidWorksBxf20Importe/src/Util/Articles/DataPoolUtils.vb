@@ -22,7 +22,7 @@ Public NotInheritable Class DataPoolUtils
 			Throw New System.ArgumentNullException(NameOf(fileName))
 		End If
 
-		Dim dataObjectName = IO.Path.GetFileNameWithoutExtension(fileName)
+		Dim dataObjectName = System.IO.Path.GetFileNameWithoutExtension(fileName)
 
 		' In BXF2015 item numbers had a prefix and where longer than 8 digits
 		If dataObjectName.Length > 16 AndAlso dataObjectName.StartsWith("A_", System.StringComparison.Ordinal) Then

@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports SolidWorks.Interop.sldworks
 
-Namespace Util.Machinigs
+Namespace Util.Machinings
     Friend NotInheritable Class GrooveUtils
 
         Private Sub New()

@@ -20,8 +20,8 @@ Namespace Schema
 	 System.Xml.Serialization.XmlIncludeAttribute(GetType(CutTemplate)),
 	 System.CodeDom.Compiler.GeneratedCode("xsdplus", "7.0.0.0"),
 	 DesignerCategory("code"),
-	 System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.vendor.example/bxf2"),
-	 System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.vendor.example/bxf2", IsNullable:=True)>
+	 System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.evvovo.com/bxf2"),
+	 System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.evvovo.com/bxf2", IsNullable:=True)>
 	Public Class Cut
 		Inherits Machining
 
@@ -103,8 +103,8 @@ Namespace Schema
 <Serializable,
  System.CodeDom.Compiler.GeneratedCode("xsdplus", "7.0.0.0"),
  DesignerCategory("code"),
- System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.vendor.example/bxf2"),
- System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.vendor.example/bxf2", IsNullable:=True)>
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.evvovo.com/bxf2"),
+ System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.evvovo.com/bxf2", IsNullable:=True)>
 Public Class Article
 	Inherits ReferenceableBXFObject
 
@@ -170,8 +170,8 @@ Namespace Schema
  AllowedInScene,
  System.CodeDom.Compiler.GeneratedCode("xsdplus", "7.0.0.0"),
  DesignerCategory("code"),
- System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.vendor.example/bxf2"),
- System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.vendor.example/bxf2", IsNullable:=True)>
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.evvovo.com/bxf2"),
+ System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.evvovo.com/bxf2", IsNullable:=True)>
 Public Class CabinetGroup
 	Inherits ReferenceableBXFObject
 	Implements IImportableAndReferenceable
@@ -239,8 +239,8 @@ Namespace Schema
 <Serializable,
  System.CodeDom.Compiler.GeneratedCode("xsdplus", "7.0.0.0"),
  DesignerCategory("code"),
- System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.vendor.example/bxf2"),
- System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.vendor.example/bxf2", IsNullable:=True)>
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.evvovo.com/bxf2"),
+ System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.evvovo.com/bxf2", IsNullable:=True)>
 Public Class Chamfer
 	Inherits Machining
 	Implements IEdgeMachining
@@ -317,8 +317,8 @@ Namespace Schema
  MachiningCollector(GetType(ExtrudingCollector(Of Drilling))),
  System.CodeDom.Compiler.GeneratedCode("xsdplus", "7.0.0.0"),
  DesignerCategory("code"),
- System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.vendor.example/bxf2"),
- System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.vendor.example/bxf2", IsNullable:=True)>
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.evvovo.com/bxf2"),
+ System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.evvovo.com/bxf2", IsNullable:=True)>
 Public Class Drilling
 	Inherits Machining
 	Implements IExtrudingMachining, IEquatable(Of Drilling)
@@ -480,8 +480,8 @@ Namespace Schema
  System.Xml.Serialization.XmlIncludeAttribute(GetType(GrooveTemplate)),
  System.CodeDom.Compiler.GeneratedCode("xsdplus", "7.0.0.0"),
  DesignerCategory("code"),
- System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.vendor.example/bxf2"),
- System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.vendor.example/bxf2", IsNullable:=True)>
+ System.Xml.Serialization.XmlTypeAttribute([Namespace]:="http://www.evvovo.com/bxf2"),
+ System.Xml.Serialization.XmlRootAttribute([Namespace]:="http://www.evvovo.com/bxf2", IsNullable:=True)>
 Public Class Groove
 	Inherits Machining
 

@@ -34,6 +34,11 @@ namespace SolidWorks.Interop.sldworks
             ComRuntime.ComRuntime.RegisterActiveObject(ProgId, this);
             FrameWidth = 1024;
             FrameHeight = 768;
+            // The default templates that come with the stand-in, as an installation brings its own.
+            var templates = Path.Combine(Path.GetDirectoryName(typeof(SldWorksClass).Assembly.Location), "Templates");
+            preferences[(int)swUserPreferenceStringValue_e.swDefaultTemplatePart] = Path.Combine(templates, "Part.prtdot");
+            preferences[(int)swUserPreferenceStringValue_e.swDefaultTemplateAssembly] = Path.Combine(templates, "Assembly.asmdot");
+            preferences[(int)swUserPreferenceStringValue_e.swDefaultTemplateDrawing] = Path.Combine(templates, "Drawing.drwdot");
         }
 
         public event DSldWorksEvents_DocumentLoadNotify2EventHandler DocumentLoadNotify2;
@@ -343,6 +348,84 @@ namespace SolidWorks.Interop.sldworks
         public void SetPromptFilename(string FileName)
         {
         }
+
+        #region Add-ins
+        // What the loaded add-ins registered: the object that takes the callbacks of each cookie,
+        // menu items and File>Open handlers.
+        private readonly Dictionary<int, object> addinCallbacks = new Dictionary<int, object>();
+        private readonly List<Registration> menuItems = new List<Registration>();
+        private readonly List<Registration> fileOpenItems = new List<Registration>();
+
+        private sealed class Registration
+        {
+            public int Cookie, DocumentType;
+            public string Item, Callback;
+        }
+
+        public bool SetAddinCallbackInfo2(long ModuleHandle, object CallbackObj, int Cookie)
+        {
+            addinCallbacks[Cookie] = CallbackObj;
+            return true;
+        }
+
+        public int AddMenuItem4(int DocumentType, int Cookie, string MenuItem, int Position, string MenuCallback, string MenuEnableMethod, string HintString, string BitmapFileName)
+        {
+            menuItems.Add(new Registration { Cookie = Cookie, DocumentType = DocumentType, Item = MenuItem, Callback = MenuCallback });
+            return menuItems.Count;
+        }
+
+        public bool RemoveMenu(int DocType, string MenuItemString, string CallbackFcnAndModule)
+        {
+            return menuItems.RemoveAll(m => m.DocumentType == DocType && m.Item == MenuItemString && m.Callback == CallbackFcnAndModule) > 0;
+        }
+
+        public bool AddFileOpenItem3(int Cookie, string MethodName, string Description, string Extension, string OptionLabel, string OptionMethod)
+        {
+            fileOpenItems.Add(new Registration { Cookie = Cookie, Item = Extension, Callback = MethodName });
+            return true;
+        }
+
+        public bool RemoveFileOpenItem2(int Cookie, string MethodName, string Description, string Extension)
+        {
+            return fileOpenItems.RemoveAll(i => i.Cookie == Cookie && i.Callback == MethodName && i.Item == Extension) > 0;
+        }
+
+        // The user's File>Open: a file of an extension that an add-in registered goes to its
+        // handler, any other opens as a document.
+        public void FileOpen(string fileName)
+        {
+            var item = fileOpenItems.FirstOrDefault(i => string.Equals("." + i.Item, Path.GetExtension(fileName), StringComparison.OrdinalIgnoreCase));
+            int errors = 0, warnings = 0;
+            if (item != null)
+                Call(item, fileName);
+            else
+                OpenDoc6(fileName, 0, 0, string.Empty, ref errors, ref warnings);
+        }
+
+        // The user picks a menu item by its caption (the text before the first '@') among those
+        // shown for the active document's type.
+        public bool RunMenuItem(string caption)
+        {
+            int type = activeDocument == null ? (int)swDocumentTypes_e.swDocNONE : (int)activeDocument.DocumentType;
+            var item = menuItems.FirstOrDefault(m => m.DocumentType == type && m.Item.Split('@')[0] == caption);
+            if (item == null)
+                return false;
+            var open = item.Callback.IndexOf('(');
+            if (open < 0)
+                Call(item);
+            else
+                Call(new Registration { Cookie = item.Cookie, Callback = item.Callback.Substring(0, open) }, item.Callback.Substring(open + 1).TrimEnd(')'));
+            return true;
+        }
+
+        // A callback "Name" or "Name(argument)" is the public method of that name of the add-in's
+        // callback object, called with the argument as a string.
+        private void Call(Registration item, params object[] arguments)
+        {
+            var target = addinCallbacks[item.Cookie];
+            target.GetType().GetMethod(item.Callback).Invoke(target, arguments);
+        }
+        #endregion
 
         // Closes every document, then ends the application.
         public void ExitApp()

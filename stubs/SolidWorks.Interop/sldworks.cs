@@ -478,6 +478,11 @@ namespace SolidWorks.Interop.sldworks
 
     public interface ISldWorks
     {
+        bool SetAddinCallbackInfo2(long ModuleHandle, object CallbackObj, int Cookie);
+        int AddMenuItem4(int DocumentType, int Cookie, string MenuItem, int Position, string MenuCallback, string MenuEnableMethod, string HintString, string BitmapFileName);
+        bool RemoveMenu(int DocType, string MenuItemString, string CallbackFcnAndModule);
+        bool AddFileOpenItem3(int Cookie, string MethodName, string Description, string Extension, string OptionLabel, string OptionMethod);
+        bool RemoveFileOpenItem2(int Cookie, string MethodName, string Description, string Extension);
         object GetMathUtility();
         object ActiveDoc { get; }
         object ActivateDoc2(string Name, bool Silent, ref int Errors);

@@ -46,7 +46,7 @@ Public Class ImporterFilesTest
         Assert.Equal("mm", bxf.Head.Unit.Name)
         Dim node = Assert.Single(bxf.Scene.Nodes)
         Assert.Equal("FU1", Assert.Single(node.FunctionUnitLinks).ReferenceId)
-        Assert.Equal({"SIDE-720", "BACK-560"}, bxf.Library.Components.Select(Function(c) c.ComponentNumber))
+        Assert.Equal({"40100720", "40200560"}, bxf.Library.Components.Select(Function(c) c.ComponentNumber))
         Assert.IsType(Of Drilling)(bxf.Library.Machinings(0))
         Assert.Equal(560.0, Assert.IsType(Of Groove)(bxf.Library.Machinings(1)).Length)
         Dim grid = Assert.IsType(Of GridMachining)(Assert.Single(bxf.Library.MachiningGroups))

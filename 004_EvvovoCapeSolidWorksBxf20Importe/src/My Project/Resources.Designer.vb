@@ -374,6 +374,18 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property MenuImportFileSelect() As String
+            Get
+                Return ResourceManager.GetString("MenuImportFileSelect", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property MenuShowOptions() As String
+            Get
+                Return ResourceManager.GetString("MenuShowOptions", resourceCulture)
+            End Get
+        End Property
+
         Friend ReadOnly Property OrientationVectorHasLength0() As String
             Get
                 Return ResourceManager.GetString("OrientationVectorHasLength0", resourceCulture)

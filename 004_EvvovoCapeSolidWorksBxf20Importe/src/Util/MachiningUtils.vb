@@ -62,9 +62,8 @@ Namespace Util
 
         Public Shared Iterator Function EnumerateMachinings(ctx As ImportContext, machiningHolder As IMachiningHolder, dissolveGroups As Boolean, predicate As Func(Of IMachiningLink, Boolean)) As IEnumerable(Of IMachiningComponent)
             ' Lazy: links are read and GetMachiningInstance is called only as the result is
-            ' enumerated. Each link must be a MachiningLink, or the loop cast throws
-            ' InvalidCastException.
-            For Each ml As MachiningLink In EnumerateMachiningLinks(machiningHolder, dissolveGroups).Where(predicate)
+            ' enumerated.
+            For Each ml As IMachiningLink In EnumerateMachiningLinks(machiningHolder, dissolveGroups).Where(predicate)
                 Yield ml.GetMachiningInstance(ctx)
             Next
         End Function

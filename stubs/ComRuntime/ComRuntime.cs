@@ -115,37 +115,43 @@ namespace ComRuntime
             return false;
         }
 
-        // A value that differs from its parent's is kept for saving.
-        private static void UnmergeSettingValue(ConfigurationElement sourceElement, ConfigurationElement parentElement, ref XmlNode ___node)
+        // The value is kept for saving, also one that equals its parent's.
+        private static void UnmergeSettingValue(ConfigurationElement sourceElement, ref XmlNode ___node)
         {
             var source = sourceElement as SettingValueElement;
-            var parent = parentElement as SettingValueElement;
-            if (source != null && source.ValueXml != null
-                && (parent == null || parent.ValueXml == null || parent.ValueXml.OuterXml != source.ValueXml.OuterXml))
+            if (source != null && source.ValueXml != null)
                 ___node = source.ValueXml;
+            // An empty value is written as an empty element: Mono's indenting writer would fill it
+            // with white space.
+            var element = ___node as XmlElement;
+            if (element != null && element.InnerXml.Length == 0)
+            {
+                element = (XmlElement)element.CloneNode(false);
+                element.IsEmpty = true;
+                ___node = element;
+            }
         }
 
-        // A saved setting keeps its name and format, which identify it in the file.
+        // A setting whose changed value is saved keeps its name and format, which identify it in
+        // the file; one left unchanged is not written.
         private static void UnmergeSetting(ConfigurationElement __instance, ConfigurationElement sourceElement)
         {
             var setting = __instance as SettingElement;
             var source = sourceElement as SettingElement;
-            if (setting != null && source != null)
+            if (setting != null && source != null && setting.Value.ValueXml != null)
             {
                 setting.Name = source.Name;
                 setting.SerializeAs = source.SerializeAs;
             }
         }
 
-        // A setting value has something to save when it differs from its parent's.
-        private static bool SettingValueHasValues(ConfigurationElement __instance, ConfigurationElement parent, ref bool __result)
+        // A setting value has something to save when it holds one.
+        private static bool SettingValueHasValues(ConfigurationElement __instance, ref bool __result)
         {
             var element = __instance as SettingValueElement;
             if (element == null)
                 return true;
-            var parentValue = parent as SettingValueElement;
-            __result = element.ValueXml != null
-                && (parentValue == null || parentValue.ValueXml == null || parentValue.ValueXml.OuterXml != element.ValueXml.OuterXml);
+            __result = element.ValueXml != null;
             return false;
         }
 

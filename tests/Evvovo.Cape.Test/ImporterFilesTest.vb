@@ -137,7 +137,7 @@ Public Class ImporterFilesTest
         End Using
     End Sub
 
-    Private NotInheritable Class MessageRecorder
+    Friend NotInheritable Class MessageRecorder
         Inherits ImportListener
 
         Public ReadOnly Logged As New List(Of Tuple(Of MessageLevel, String))

@@ -38,6 +38,7 @@ Public Class LoggingTest
 
     <Fact>
     Public Sub ApplicationUsageGoesToThePluggedLoggers()
+        RecordingAppLogger.Calls.Clear()
         Assert.True(CapeLog.DatabaseLoggingEnabled)
         Assert.True(CapeLog.LogApplicationStarted("BxfImport"))
         Dim session As Integer = CapeLog.LogApplicationSessionStart("BxfImport")

@@ -2,14 +2,15 @@
 // selection, views and managers, custom properties and assembly components.
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using SolidWorks.Interop.swconst;
 
 namespace SolidWorks.Interop.sldworks
 {
-    internal sealed class FeatureImpl : Feature
+    internal class FeatureImpl : Feature
     {
-        private readonly ModelDocument document;
+        protected readonly ModelDocument document;
 
         public FeatureImpl(ModelDocument document, string name, string typeName, string parameters)
         {
@@ -21,7 +22,7 @@ namespace SolidWorks.Interop.sldworks
 
         public string Name { get; set; }
         public readonly string TypeName;
-        public readonly string Parameters;
+        public string Parameters;
 
         public object GetNextFeature()
         {
@@ -34,9 +35,13 @@ namespace SolidWorks.Interop.sldworks
             return TypeName;
         }
 
+        // A reference plane: through its origin (the model's origin unless given) with its normal.
         public object GetSpecificFeature2()
         {
-            throw new NotSupportedException("Reference plane geometry is not in the stand-in yet.");
+            if (TypeName != "RefPlane")
+                return this;
+            var origin = FeatureParameters.Get(Parameters, "origin");
+            return new RefPlaneImpl(origin == null ? new double[3] : Vec.Parse(origin), Vec.Parse(FeatureParameters.Get(Parameters, "normal")));
         }
 
         public bool Select2(bool Append, int Mark)
@@ -119,6 +124,8 @@ namespace SolidWorks.Interop.sldworks
             entries.Clear();
         }
 
+        internal IEnumerable<object> Items { get { return entries.Select(e => e.Item); } }
+
         internal bool Select(object item, bool append, int mark, int type)
         {
             if (!append)
@@ -180,13 +187,81 @@ namespace SolidWorks.Interop.sldworks
         public bool EnableFeatureTree { get; set; }
         public bool EnableFeatureTreeWindow { get; set; }
 
-        public object InsertRefPlane(int FirstConstraint, double FirstConstraintValue, int SecondConstraint, double SecondConstraintValue, int ThirdConstraint, double ThirdConstraintValue) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public Feature FeatureExtrusion3(bool Sd, bool Flip, bool Dir, int T1, int T2, double D1, double D2, bool Dchk1, bool Dchk2, bool Ddir1, bool Ddir2, double Dang1, double Dang2, bool OffsetReverse1, bool OffsetReverse2, bool TranslateSurface1, bool TranslateSurface2, bool Merge, bool UseFeatScope, bool UseAutoSelect, int T0, double StartOffset, bool FlipStartOffset) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public Feature FeatureCut3(bool Sd, bool Flip, bool Dir, int T1, int T2, double D1, double D2, bool Dchk1, bool Dchk2, bool Ddir1, bool Ddir2, double Dang1, double Dang2, bool OffsetReverse1, bool OffsetReverse2, bool TranslateSurface1, bool TranslateSurface2, bool NormalCut, bool UseFeatScope, bool UseAutoSelect, bool AssemblyFeatureScope, bool AutoSelectComponents, bool PropagateFeatureToParts, int T0, double StartOffset, bool FlipStartOffset) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public object FeatureFillet(int Options, double R1, int Ftyp, int OverflowType, object Radii, object SetBackDistances, object PointRadiusArray) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public Feature InsertCoordinateSystem(bool XFlipped, bool YFlipped, bool ZFlipped) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public Feature InsertCutSurface(bool Flip, int KeepPieceIndex, bool Reserved1, bool Reserved2, object Reserved3, out int Errors) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public Feature InsertFeatureChamfer(int Options, int ChamferType, double Width, double Angle, double OtherDist, double VertexChamDist1, double VertexChamDist2, double VertexChamDist3) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        // A new feature, named after its kind and numbered on.
+        private Feature Add(string prefix, string typeName, string parameters)
+        {
+            int number = document.Features.Count(f => f.TypeName == typeName) + 1;
+            var feature = new FeatureImpl(document, prefix + number, typeName, parameters);
+            document.Features.Add(feature);
+            document.ClearSelection2(true);
+            return feature;
+        }
+
+        // The plane through the selected sketch point, normal to the selected line.
+        public object InsertRefPlane(int FirstConstraint, double FirstConstraintValue, int SecondConstraint, double SecondConstraintValue, int ThirdConstraint, double ThirdConstraintValue)
+        {
+            var point = document.Selection.Items.OfType<SketchPointImpl>().FirstOrDefault();
+            var line = document.Selection.Items.OfType<SketchSegmentImpl>().FirstOrDefault(s => s.Center == null);
+            if (point == null || line == null)
+                return null;
+            return Add("Plane", "RefPlane", "origin=" + Vec.Format(point.Point) + ";normal=" + Vec.Format(Vec.Unit(Vec.Sub(line.End, line.Start))));
+        }
+
+        // The active sketch's profiles extruded by D1 along its normal, or against it with Dir.
+        private Feature Extrude(string prefix, string typeName, bool reversed, double depth)
+        {
+            var sketch = document.Sketches.Active as SketchImpl;
+            if (sketch == null || sketch.Is3D || depth <= 0)
+                return null;
+            var profiles = sketch.Profiles();
+            document.Sketches.InsertSketch(true);
+            if (profiles.Count == 0)
+                return null;
+            var direction = reversed ? Vec.Scale(sketch.Normal, -1) : sketch.Normal;
+            return Add(prefix, typeName, "sketch=" + sketch.Name + ";depth=" + depth.ToString("R", CultureInfo.InvariantCulture) + ";direction=" + Vec.Format(direction) + ";profiles=" + string.Join("/", profiles));
+        }
+
+        public Feature FeatureExtrusion3(bool Sd, bool Flip, bool Dir, int T1, int T2, double D1, double D2, bool Dchk1, bool Dchk2, bool Ddir1, bool Ddir2, double Dang1, double Dang2, bool OffsetReverse1, bool OffsetReverse2, bool TranslateSurface1, bool TranslateSurface2, bool Merge, bool UseFeatScope, bool UseAutoSelect, int T0, double StartOffset, bool FlipStartOffset)
+        {
+            return Extrude("Boss-Extrude", "Extrusion", Dir, D1);
+        }
+
+        // A cut goes into the material, against the normal of the sketch's plane, or along it with Dir.
+        public Feature FeatureCut3(bool Sd, bool Flip, bool Dir, int T1, int T2, double D1, double D2, bool Dchk1, bool Dchk2, bool Ddir1, bool Ddir2, double Dang1, double Dang2, bool OffsetReverse1, bool OffsetReverse2, bool TranslateSurface1, bool TranslateSurface2, bool NormalCut, bool UseFeatScope, bool UseAutoSelect, bool AssemblyFeatureScope, bool AutoSelectComponents, bool PropagateFeatureToParts, int T0, double StartOffset, bool FlipStartOffset)
+        {
+            return Extrude("Cut-Extrude", "Cut", !Dir, D1);
+        }
+
+        private string SelectedEdges()
+        {
+            var edges = document.Selection.Items.OfType<EdgeImpl>().ToList();
+            return edges.Count == 0 ? null : string.Join("/", edges);
+        }
+
+        public object FeatureFillet(int Options, double R1, int Ftyp, int OverflowType, object Radii, object SetBackDistances, object PointRadiusArray)
+        {
+            var edges = SelectedEdges();
+            return edges == null ? null : Add("Fillet", "Fillet", "radius=" + R1.ToString("R", CultureInfo.InvariantCulture) + ";edges=" + edges);
+        }
+
+        public Feature InsertFeatureChamfer(int Options, int ChamferType, double Width, double Angle, double OtherDist, double VertexChamDist1, double VertexChamDist2, double VertexChamDist3)
+        {
+            var edges = SelectedEdges();
+            return edges == null ? null : Add("Chamfer", "Chamfer", "distance1=" + Width.ToString("R", CultureInfo.InvariantCulture) + ";distance2=" + OtherDist.ToString("R", CultureInfo.InvariantCulture) + ";edges=" + edges);
+        }
+
+        public Feature InsertCoordinateSystem(bool XFlipped, bool YFlipped, bool ZFlipped)
+        {
+            return Add("Coordinate System", "CoordSys", string.Empty);
+        }
+
+        // The body cut by the selected plane.
+        public Feature InsertCutSurface(bool Flip, int KeepPieceIndex, bool Reserved1, bool Reserved2, object Reserved3, out int Errors)
+        {
+            var plane = document.Selection.Items.OfType<FeatureImpl>().FirstOrDefault(f => f.TypeName == "RefPlane");
+            Errors = plane == null ? 1 : 0;
+            return plane == null ? null : Add("SurfaceCut", "SurfaceCut", "plane=" + plane.Name + ";flip=" + Flip);
+        }
 
         public Feature InsertMoveCopyBody2(double TransX, double TransY, double TransZ, double TransDist, double RotPointX, double RotPointY, double RotPointZ, double RotAngleX, double RotAngleY, double RotAngleZ, bool BCopy, int NumCopies)
         {
@@ -196,16 +271,96 @@ namespace SolidWorks.Interop.sldworks
 
     internal sealed class SketchManagerImpl : SketchManager
     {
+        private readonly ModelDocument document;
+
+        public SketchManagerImpl(ModelDocument document)
+        {
+            this.document = document;
+        }
+
         public bool AddToDB { get; set; }
         public bool DisplayWhenAdded { get; set; } = true;
 
-        public object ActiveSketch { get { return null; } }
-        public SketchSegment CreateCircleByRadius(double XC, double YC, double Zc, double Radius) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public SketchPoint CreatePoint(double X, double Y, double Z) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public void InsertSketch(bool UpdateEditRebuild) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public void Insert3DSketch(bool UpdateEditRebuild) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public SketchSegment CreateLine(double X1, double Y1, double Z1, double X2, double Y2, double Z2) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
-        public object CreateCornerRectangle(double X1, double Y1, double Z1, double X2, double Y2, double Z2) { throw new NotSupportedException("Sketching and features are not in the stand-in yet."); }
+        internal object Active;
+        public object ActiveSketch { get { return Active; } }
+
+        // Closes the open sketch, or opens one on the selected plane or planar face.
+        public void InsertSketch(bool UpdateEditRebuild)
+        {
+            if (Close())
+                return;
+            var selected = document.Selection.Items.FirstOrDefault();
+            var plane = selected as FeatureImpl;
+            var face = selected as FaceImpl;
+            if (plane != null && plane.TypeName == "RefPlane")
+            {
+                var origin = FeatureParameters.Get(plane.Parameters, "origin");
+                Open(origin == null ? new double[3] : Vec.Parse(origin), Vec.Parse(FeatureParameters.Get(plane.Parameters, "normal")), false);
+            }
+            else if (face != null && face.PlaneNormal != null)
+                Open(face.Origin, face.PlaneNormal, false);
+        }
+
+        public void Insert3DSketch(bool UpdateEditRebuild)
+        {
+            if (!Close())
+                Open(new double[3], new[] { 0.0, 0, 1 }, true);
+        }
+
+        private void Open(double[] origin, double[] normal, bool is3D)
+        {
+            string typeName = is3D ? "3DProfileFeature" : "ProfileFeature";
+            var sketch = new SketchImpl(document, (is3D ? "3DSketch" : "Sketch") + (document.Features.Count(f => f.TypeName == typeName) + 1), origin, normal, is3D);
+            document.Features.Add(sketch);
+            document.ClearSelection2(true);
+            Active = sketch;
+        }
+
+        private bool Close()
+        {
+            var sketch = Active as SketchImpl;
+            if (sketch == null)
+                return false;
+            sketch.Close();
+            Active = null;
+            return true;
+        }
+
+        private T Add<T>(T entity)
+        {
+            var sketch = Active as SketchImpl;
+            if (sketch == null)
+                return default(T);
+            sketch.Entities.Add(entity);
+            return entity;
+        }
+
+        private double[] Model(double x, double y, double z)
+        {
+            return ((SketchImpl)Active).ToModel(x, y, z);
+        }
+
+        public SketchSegment CreateCircleByRadius(double XC, double YC, double Zc, double Radius)
+        {
+            return Active == null ? null : Add(new SketchSegmentImpl(document) { Center = Model(XC, YC, Zc), Radius = Radius });
+        }
+
+        public SketchPoint CreatePoint(double X, double Y, double Z)
+        {
+            return Active == null ? null : Add(new SketchPointImpl(document, X, Y, Z, Model(X, Y, Z)));
+        }
+
+        public SketchSegment CreateLine(double X1, double Y1, double Z1, double X2, double Y2, double Z2)
+        {
+            return Active == null ? null : Add(new SketchSegmentImpl(document) { Start = Model(X1, Y1, Z1), End = Model(X2, Y2, Z2) });
+        }
+
+        public object CreateCornerRectangle(double X1, double Y1, double Z1, double X2, double Y2, double Z2)
+        {
+            if (Active == null)
+                return null;
+            return new object[] { CreateLine(X1, Y1, 0, X2, Y1, 0), CreateLine(X2, Y1, 0, X2, Y2, 0), CreateLine(X2, Y2, 0, X1, Y2, 0), CreateLine(X1, Y2, 0, X1, Y1, 0) };
+        }
 
         public int GetSketchBlockDefinitionCount() { return 0; }
         public object GetSketchBlockDefinitions() { return null; }

@@ -23,7 +23,7 @@ namespace SolidWorks.Interop.sldworks
         internal readonly SelectionManagerImpl Selection = new SelectionManagerImpl();
         private readonly ModelViewImpl view = new ModelViewImpl();
         private readonly FeatureManagerImpl featureManager;
-        private readonly SketchManagerImpl sketchManager = new SketchManagerImpl();
+        internal readonly SketchManagerImpl Sketches;
         private readonly ConfigurationManagerImpl configurationManager;
         private int locks;
 
@@ -35,6 +35,7 @@ namespace SolidWorks.Interop.sldworks
             IsReadOnly = readOnly;
             Visible = true;
             featureManager = new FeatureManagerImpl(this);
+            Sketches = new SketchManagerImpl(this);
             configurationManager = new ConfigurationManagerImpl(this);
             Load(content);
         }
@@ -121,7 +122,7 @@ namespace SolidWorks.Interop.sldworks
         public ConfigurationManager ConfigurationManager { get { return configurationManager; } }
         public ModelDocExtension Extension { get { return this; } }
         public FeatureManager FeatureManager { get { return featureManager; } }
-        public SketchManager SketchManager { get { return sketchManager; } }
+        public SketchManager SketchManager { get { return Sketches; } }
         public object SelectionManager { get { return Selection; } }
         public bool Visible { get; set; }
 
@@ -398,9 +399,14 @@ namespace SolidWorks.Interop.sldworks
             return Features.FirstOrDefault(f => f.Name == Name);
         }
 
+        // The bodies of its extrusions, each from the extrusion's first profile.
         public object GetBodies2(int BodyType, bool BVisibleOnly)
         {
-            return null;
+            var bodies = Features.Where(f => f.TypeName == "Extrusion").Select(f => (object)new BodyImpl(this, f.Name,
+                Profile.Parse(FeatureParameters.Get(f.Parameters, "profiles").Split('/')[0]),
+                Vec.Parse(FeatureParameters.Get(f.Parameters, "direction")),
+                double.Parse(FeatureParameters.Get(f.Parameters, "depth"), System.Globalization.CultureInfo.InvariantCulture))).ToArray();
+            return bodies.Length == 0 ? null : bodies;
         }
 
         public void MirrorPart()

@@ -183,7 +183,10 @@ Public Class AddinImportTest
                                 If clicked Then Control(Of Button)(window, "AbortImportButton").PerformClick()
                             End Sub).Wait()
                     Loop
-                    File.WriteAllLines(index, Directory.GetFiles(_fx.ArticleDirectory, "*.sldprt"))
+                    ' Written by another process: Mono's file sharing rules refuse a second handle here.
+                    Dim list = Path.Combine(_fx.Directory, "articles.list")
+                    File.WriteAllLines(list, Directory.GetFiles(_fx.ArticleDirectory, "*.sldprt"))
+                    Process.Start("sh", $"-c ""cat '{list}' > '{index}'""").WaitForExit()
                 End Sub)
             _app.FileOpen(WriteSample("Aborted"))
             abort.Wait()

@@ -190,7 +190,7 @@ namespace SolidWorks.Interop.sldworks
         // A new feature, named after its kind and numbered on.
         private Feature Add(string prefix, string typeName, string parameters)
         {
-            int number = document.Features.Count(f => f.TypeName == typeName) + 1;
+            int number = document.Features.Count(f => f.TypeName == typeName && f.Name.StartsWith(prefix, StringComparison.Ordinal)) + 1;
             var feature = new FeatureImpl(document, prefix + number, typeName, parameters);
             document.Features.Add(feature);
             document.ClearSelection2(true);

@@ -104,7 +104,7 @@ Public Class AddinImportTest
     ''' <summary>
     ''' The text of the status window that the import left open; closes it as the user does.
     ''' </summary>
-    Private Shared Function CloseStatusWindow() As String
+    Friend Shared Function CloseStatusWindow() As String
         Dim text As String = Nothing
         OnNextWindow(Of StatusForm)(
             Sub(window)

@@ -253,17 +253,13 @@ namespace SolidWorks.Interop.sldworks
         private readonly BodyImpl body;
         public readonly double[] PlaneNormal;
         public readonly Profile Boundary;
-        private readonly double[] axis;
-        private readonly double height;
 
-        public FaceImpl(ModelDocument document, BodyImpl body, Profile boundary, double[] normal, double[] axis = null, double height = 0)
+        public FaceImpl(ModelDocument document, BodyImpl body, Profile boundary, double[] normal)
         {
             this.document = document;
             this.body = body;
             Boundary = boundary;
             PlaneNormal = normal;
-            this.axis = axis;
-            this.height = height;
         }
 
         public object Normal { get { return PlaneNormal == null ? new double[3] : (double[])PlaneNormal.Clone(); } }
@@ -276,17 +272,10 @@ namespace SolidWorks.Interop.sldworks
 
         public double[] Origin { get { return Boundary.Center ?? Boundary.Points[0]; } }
 
+        // The nearest point of a planar face.
         public object GetClosestPointOn(double X, double Y, double Z)
         {
             var point = new[] { X, Y, Z };
-            if (PlaneNormal == null)
-            {
-                // The side of a cylinder: the nearest point of its surface between its caps.
-                var along = Math.Max(0, Math.Min(height, Vec.Dot(Vec.Sub(point, Boundary.Center), axis)));
-                var foot = Vec.Add(Boundary.Center, Vec.Scale(axis, along));
-                var radial = Vec.Sub(point, foot);
-                return Vec.Add(foot, Vec.Length(radial) < 1e-12 ? new double[3] : Vec.Scale(Vec.Unit(radial), Boundary.Radius));
-            }
             var projected = Vec.Sub(point, Vec.Scale(PlaneNormal, Vec.Dot(Vec.Sub(point, Origin), PlaneNormal)));
             if (Boundary.Center != null)
             {
@@ -325,21 +314,7 @@ namespace SolidWorks.Interop.sldworks
 
         public object GetTessTriangles(bool NoConversion)
         {
-            var points = Boundary.Center == null ? Boundary.Points : BodyImpl.Circle(Boundary, axis ?? PlaneNormal);
-            var triangles = new List<double[]>();
-            if (PlaneNormal == null)
-            {
-                var top = points.Select(p => Vec.Add(p, Vec.Scale(axis, height))).ToList();
-                for (int i = 0; i < points.Count; i++)
-                {
-                    int j = (i + 1) % points.Count;
-                    triangles.AddRange(new[] { points[i], points[j], top[j], points[i], top[j], top[i] });
-                }
-            }
-            else
-                for (int i = 1; i + 1 < points.Count; i++)
-                    triangles.AddRange(new[] { points[0], points[i], points[i + 1] });
-            return triangles.SelectMany(p => p).Select(v => (float)v).ToArray();
+            throw new NotSupportedException("Tessellation is not in the stand-in.");
         }
 
         public bool Select4(bool Append, SelectData Data)
@@ -365,7 +340,7 @@ namespace SolidWorks.Interop.sldworks
                 var top = new Profile { Center = Vec.Add(profile.Center, offset), Radius = profile.Radius };
                 Faces.Add(new FaceImpl(document, this, profile, Vec.Scale(direction, -1)));
                 Faces.Add(new FaceImpl(document, this, top, direction));
-                Faces.Add(new FaceImpl(document, this, profile, null, direction, depth));
+                Faces.Add(new FaceImpl(document, this, profile, null));
                 Edges.Add(new EdgeImpl(document, null, null));
                 Edges.Add(new EdgeImpl(document, null, null));
                 return;
@@ -397,12 +372,5 @@ namespace SolidWorks.Interop.sldworks
             return document.Selection.Select(this, Append, Data == null ? 0 : Data.Mark, (int)swSelectType_e.swSelSOLIDBODIES);
         }
 
-        // Points around a circle, for its triangles.
-        internal static List<double[]> Circle(Profile circle, double[] normal)
-        {
-            var frame = Vec.Frame(normal);
-            return Enumerable.Range(0, 32).Select(i => Vec.Add(circle.Center, Vec.Add(
-                Vec.Scale(frame[0], circle.Radius * Math.Cos(i * Math.PI / 16)), Vec.Scale(frame[1], circle.Radius * Math.Sin(i * Math.PI / 16))))).ToList();
-        }
     }
 }

@@ -390,16 +390,11 @@ namespace SolidWorks.Interop.sldworks
             return fileOpenItems.RemoveAll(i => i.Cookie == Cookie && i.Callback == MethodName && i.Item == Extension) > 0;
         }
 
-        // The user's File>Open: a file of an extension that an add-in registered goes to its
-        // handler, any other opens as a document.
+        // The user's File>Open of a file of an extension that an add-in registered: its handler
+        // opens it.
         public void FileOpen(string fileName)
         {
-            var item = fileOpenItems.FirstOrDefault(i => string.Equals("." + i.Item, Path.GetExtension(fileName), StringComparison.OrdinalIgnoreCase));
-            int errors = 0, warnings = 0;
-            if (item != null)
-                Call(item, fileName);
-            else
-                OpenDoc6(fileName, 0, 0, string.Empty, ref errors, ref warnings);
+            Call(fileOpenItems.First(i => string.Equals("." + i.Item, Path.GetExtension(fileName), StringComparison.OrdinalIgnoreCase)), fileName);
         }
 
         // The user picks a menu item by its caption (the text before the first '@') among those

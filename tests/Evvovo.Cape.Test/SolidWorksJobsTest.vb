@@ -1,0 +1,67 @@
+Imports System.IO
+Imports Evvovo.Cape.SolidWorks
+Imports Evvovo.Cape.SolidWorks.Extension
+Imports Evvovo.Cape.SolidWorks.Util
+Imports SolidWorks.Interop.sldworks
+Imports SolidWorks.Interop.swconst
+
+''' <summary>
+''' The jobs 007 offers its callers beyond documents, on the SolidWorks stand-in.
+''' </summary>
+<Collection("Runtime")>
+Public Class SolidWorksJobsTest
+    Implements IClassFixture(Of SolidWorksFixture)
+
+    Private ReadOnly _sw As SolidWorksFixture
+    Private ReadOnly _app As SolidApplication
+
+    Public Sub New(fixture As SolidWorksFixture)
+        _sw = fixture
+        _app = fixture.Application
+    End Sub
+
+    <Fact>
+    Public Sub CustomPropertiesAreReadBackAsTheyWereWritten()
+        Using part = CType(_app.CreateNewDocument(swDocumentTypes_e.swDocPART, _sw.PathOf("properties.sldprt")), SolidPart)
+            part.AddConfiguration("Long", "", True)
+            Dim record As New DocumentRecord(part, New SolidPropertyManager(part.Model.Extension.CustomPropertyManager("")))
+            record.SetInt32("Count", 3)
+            record.SetDouble("Width", 0.5)
+            record.SetBoolean("Painted", True)
+            record.SetDateTime("Made", New Date(2026, 12, 15))
+            record.Item("Name") = "Side"
+            record.Save()
+
+            Assert.Equal(Of Object)({3, 0.5, True, New Date(2026, 12, 15), "Side"},
+                                    {"Count", "Width", "Painted", "Made", "Name"}.Select(Function(n) record.Item(n)))
+            Assert.Null(record.GetValue("Missing"))
+            Assert.True(ModelDoc2Extensions.SetPropertyForAllConfigs(part.Model, "Material", "Oak"))
+            Assert.Equal({"Oak", "Oak", "Oak"}, {"", "Default", "Long"}.Select(Function(c) CustomPropertyManagerExtensions.GetProperty(part.Model.Extension.CustomPropertyManager(c), "Material")))
+            Assert.Contains("Count", File.ReadAllText(_sw.PathOf("properties.sldprt")))
+            _app.CloseDocument(part.Model)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ConfigurationsAreAddedActivatedAndEnumerated()
+        Using assembly = CType(_app.CreateNewDocument(swDocumentTypes_e.swDocASSEMBLY), SolidAssembly)
+            assembly.AddConfiguration("Open", "", False)
+            Assert.Equal("Open", assembly.GetConfigurationName())
+            Assert.True(assembly.ActivateConfiguration("Default"))
+            Assert.True(assembly.HasConfiguration("Open"))
+            Assert.True(assembly.AddDisplayState("Exploded"))
+            Assert.True(assembly.ActivateDisplayState("Exploded"))
+            Assert.Equal("Exploded", assembly.GetDisplayStates()(0))
+
+            Dim visited As New List(Of String)
+            Using configurations As New SolidConfigEnumerator2(assembly, True, True)
+                While configurations.MoveNext()
+                    visited.Add(assembly.GetConfigurationName())
+                End While
+            End Using
+            Assert.Equal({"Default", "Open"}, visited)
+            Assert.Equal("Default", assembly.GetConfigurationName())
+            _app.CloseDocument(assembly.Model)
+        End Using
+    End Sub
+End Class

@@ -64,4 +64,30 @@ Public Class SolidWorksJobsTest
             _app.CloseDocument(assembly.Model)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ObjectsAreSelectedWithMarksAndReadBack()
+        Using part = CType(_app.CreateNewDocument(swDocumentTypes_e.swDocPART), SolidPart)
+            Dim selection As New SolidSelection(part)
+            Dim front = part.GetPlane(StandardPlane.Front)
+            Dim top = part.GetPlane(StandardPlane.Top)
+            part.Model.SketchManager.Insert3DSketch(True)
+            Dim point = part.Model.SketchManager.CreatePoint(0.1, 0.2, 0.3)
+
+            Assert.True(selection.SelectObject(front, False, 1))
+            Assert.True(selection.SelectObject(top, True, 2))
+            Assert.True(selection.SelectObject(point, True, 2))
+            Assert.Equal({3, 2}, {selection.GetSelectionCount(), selection.GetSelectionCount(2)})
+            Assert.Same(point, selection.GetSelection(1, 2))
+            Assert.Equal(2, selection.GetSelectionMark(1))
+            Assert.Equal(swSelectType_e.swSelDATUMPLANES, selection.GetSelectionType(0))
+            Assert.Equal({point}, selection.GetSelectionList(swSelectType_e.swSelSKETCHPOINTS))
+            selection.SetSelectionPoint(2, New SolidPoint({1.0, 2.0, 3.0}))
+            Assert.Equal(2.0, selection.GetSelectionPoint(2, False).Y)
+            Assert.Same(front, SolidSelection.GetSelectedObject(part.Model))
+            selection.ClearSelection()
+            Assert.Empty(selection.GetSelectionList())
+            _app.CloseDocument(part.Model)
+        End Using
+    End Sub
 End Class

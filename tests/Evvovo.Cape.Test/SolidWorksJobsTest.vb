@@ -90,4 +90,29 @@ Public Class SolidWorksJobsTest
             _app.CloseDocument(part.Model)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AProgressBarRunsAndPointsFollowTheirSketchPointsAndVertices()
+        Using progress As New SolidProgressBar(_app, "Importing", 0, 10)
+            progress.SetStatus(5, "Half way")
+            Assert.Throws(Of SolidWorksException)(Sub() progress.SetStatus(11))
+        End Using
+
+        Using part = CType(_app.OpenDocument(Path.Combine(Path.GetDirectoryName(ImporterFilesTest.SamplePath), "Articles", "40100720.sldprt"), True), SolidPart)
+            Assert.Equal(ModifyRequirements.None, part.GetBlockedRequirements())
+            Dim body = CType(CType(part.Part.GetBodies2(swBodyType_e.swSolidBody, True), Object())(0), Body2)
+            Dim edge = CType(CType(body.GetEdges(), Object())(0), Edge)
+            Using corner As New SolidVertexPoint(CType(edge.GetEndVertex(), Vertex))
+                Assert.Equal({0.56, 0, 0}, {corner.X, corner.Y, corner.Z})
+                Assert.Throws(Of NotSupportedException)(Sub() corner.X = 1)
+            End Using
+
+            part.Model.SketchManager.Insert3DSketch(True)
+            Using point As New SolidSketchPoint(part.Model.SketchManager.CreatePoint(0.1, 0.2, 0.3))
+                point.Y = 0.5
+                Assert.Equal(0.5, point.SketchPoint.Y)
+            End Using
+            _app.CloseDocument(part.Model)
+        End Using
+    End Sub
 End Class

@@ -194,6 +194,7 @@ namespace SolidWorks.Interop.sldworks
             var feature = new FeatureImpl(document, prefix + number, typeName, parameters);
             document.Features.Add(feature);
             document.ClearSelection2(true);
+            document.RaiseModify();
             return feature;
         }
 
@@ -404,6 +405,7 @@ namespace SolidWorks.Interop.sldworks
                 document.Properties.Remove(existing);
             }
             document.Properties.Add(new PropertyData(configuration, FieldName, FieldType, FieldValue ?? string.Empty));
+            document.RaiseModify();
             return (int)swCustomInfoAddResult_e.swCustomInfoAddResult_AddedOrChanged;
         }
 

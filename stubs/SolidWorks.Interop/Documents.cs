@@ -113,6 +113,8 @@ namespace SolidWorks.Interop.sldworks
         // Notifications that the document kinds raise through their own events.
         internal abstract int RaiseDestroy(int destroyType);
         internal virtual int RaiseFileSave(string fileName) { return 0; }
+        // A feature, property or component was added or changed.
+        internal virtual void RaiseModify() { }
         internal virtual int RaiseFileSaveAs(string fileName) { return 0; }
         internal virtual void RaiseFileSavePost(int saveType, string fileName) { }
         internal virtual void RaiseFileReload(bool before) { }
@@ -375,6 +377,7 @@ namespace SolidWorks.Interop.sldworks
         internal override swDocumentTypes_e DocumentType { get { return swDocumentTypes_e.swDocPART; } }
 
         public event DPartDocEvents_DestroyNotify2EventHandler DestroyNotify2;
+        public event DPartDocEvents_ModifyNotifyEventHandler ModifyNotify;
         public event DPartDocEvents_FileReloadNotifyEventHandler FileReloadNotify;
         public event DPartDocEvents_FileReloadPreNotifyEventHandler FileReloadPreNotify;
         public event DPartDocEvents_FileSaveAsNotify2EventHandler FileSaveAsNotify2;
@@ -385,6 +388,7 @@ namespace SolidWorks.Interop.sldworks
         public event DPartDocEvents_SaveToStorageNotifyEventHandler SaveToStorageNotify;
 
         internal override int RaiseDestroy(int destroyType) { var h = DestroyNotify2; return h == null ? 0 : h(destroyType); }
+        internal override void RaiseModify() { var h = ModifyNotify; if (h != null) h(); }
         internal override int RaiseFileSave(string fileName) { var h = FileSaveNotify; return h == null ? 0 : h(fileName); }
         internal override int RaiseFileSaveAs(string fileName) { var h = FileSaveAsNotify2; return h == null ? 0 : h(fileName); }
         internal override void RaiseFileSavePost(int saveType, string fileName) { var h = FileSavePostNotify; if (h != null) h(saveType, fileName); }
@@ -427,8 +431,10 @@ namespace SolidWorks.Interop.sldworks
         internal override swDocumentTypes_e DocumentType { get { return swDocumentTypes_e.swDocASSEMBLY; } }
 
         public event DAssemblyDocEvents_DestroyNotify2EventHandler DestroyNotify2;
+        public event DAssemblyDocEvents_ModifyNotifyEventHandler ModifyNotify;
 
         internal override int RaiseDestroy(int destroyType) { var h = DestroyNotify2; return h == null ? 0 : h(destroyType); }
+        internal override void RaiseModify() { var h = ModifyNotify; if (h != null) h(); }
 
         protected override void LoadComponents(DocumentFile content)
         {
@@ -507,6 +513,7 @@ namespace SolidWorks.Interop.sldworks
         internal override swDocumentTypes_e DocumentType { get { return swDocumentTypes_e.swDocDRAWING; } }
 
         public event DDrawingDocEvents_DestroyNotify2EventHandler DestroyNotify2;
+        public event DDrawingDocEvents_ModifyNotifyEventHandler ModifyNotify;
         public event DDrawingDocEvents_FileReloadNotifyEventHandler FileReloadNotify;
         public event DDrawingDocEvents_FileReloadPreNotifyEventHandler FileReloadPreNotify;
         public event DDrawingDocEvents_FileSaveAsNotify2EventHandler FileSaveAsNotify2;
@@ -517,6 +524,7 @@ namespace SolidWorks.Interop.sldworks
         public event DDrawingDocEvents_SaveToStorageNotifyEventHandler SaveToStorageNotify;
 
         internal override int RaiseDestroy(int destroyType) { var h = DestroyNotify2; return h == null ? 0 : h(destroyType); }
+        internal override void RaiseModify() { var h = ModifyNotify; if (h != null) h(); }
         internal override int RaiseFileSave(string fileName) { var h = FileSaveNotify; return h == null ? 0 : h(fileName); }
         internal override int RaiseFileSaveAs(string fileName) { var h = FileSaveAsNotify2; return h == null ? 0 : h(fileName); }
         internal override void RaiseFileSavePost(int saveType, string fileName) { var h = FileSavePostNotify; if (h != null) h(saveType, fileName); }

@@ -21,10 +21,12 @@ namespace SolidWorks.Interop.sldworks
     }
 
     public delegate int DAssemblyDocEvents_DestroyNotify2EventHandler(int DestroyType);
+    public delegate int DAssemblyDocEvents_ModifyNotifyEventHandler();
 
     public interface AssemblyDoc : IAssemblyDoc
     {
         event DAssemblyDocEvents_DestroyNotify2EventHandler DestroyNotify2;
+        event DAssemblyDocEvents_ModifyNotifyEventHandler ModifyNotify;
     }
 
     public interface IAttribute
@@ -122,6 +124,7 @@ namespace SolidWorks.Interop.sldworks
     }
 
     public delegate int DDrawingDocEvents_DestroyNotify2EventHandler(int DestroyType);
+    public delegate int DDrawingDocEvents_ModifyNotifyEventHandler();
     public delegate int DDrawingDocEvents_FileReloadNotifyEventHandler();
     public delegate int DDrawingDocEvents_FileReloadPreNotifyEventHandler();
     public delegate int DDrawingDocEvents_FileSaveAsNotify2EventHandler(string FileName);
@@ -134,6 +137,7 @@ namespace SolidWorks.Interop.sldworks
     public interface DrawingDoc : IDrawingDoc
     {
         event DDrawingDocEvents_DestroyNotify2EventHandler DestroyNotify2;
+        event DDrawingDocEvents_ModifyNotifyEventHandler ModifyNotify;
         event DDrawingDocEvents_FileReloadNotifyEventHandler FileReloadNotify;
         event DDrawingDocEvents_FileReloadPreNotifyEventHandler FileReloadPreNotify;
         event DDrawingDocEvents_FileSaveAsNotify2EventHandler FileSaveAsNotify2;
@@ -336,6 +340,7 @@ namespace SolidWorks.Interop.sldworks
     }
 
     public delegate int DPartDocEvents_DestroyNotify2EventHandler(int DestroyType);
+    public delegate int DPartDocEvents_ModifyNotifyEventHandler();
     public delegate int DPartDocEvents_FileReloadNotifyEventHandler();
     public delegate int DPartDocEvents_FileReloadPreNotifyEventHandler();
     public delegate int DPartDocEvents_FileSaveAsNotify2EventHandler(string FileName);
@@ -348,6 +353,7 @@ namespace SolidWorks.Interop.sldworks
     public interface PartDoc : IPartDoc
     {
         event DPartDocEvents_DestroyNotify2EventHandler DestroyNotify2;
+        event DPartDocEvents_ModifyNotifyEventHandler ModifyNotify;
         event DPartDocEvents_FileReloadNotifyEventHandler FileReloadNotify;
         event DPartDocEvents_FileReloadPreNotifyEventHandler FileReloadPreNotify;
         event DPartDocEvents_FileSaveAsNotify2EventHandler FileSaveAsNotify2;

@@ -1,6 +1,8 @@
 Imports System.IO
 Imports Evvovo.Cape.SolidWorks
 Imports Evvovo.Cape.SolidWorks.Extension
+Imports Evvovo.Cape.SolidWorks.Managed
+Imports Evvovo.Cape.SolidWorks.Managed.Events
 Imports Evvovo.Cape.SolidWorks.Util
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
@@ -115,4 +117,48 @@ Public Class SolidWorksJobsTest
             _app.CloseDocument(part.Model)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub DocumentEventsReachWeakListenersThatStayCollectable()
+        Dim partPath As String = _sw.PathOf("events.sldprt")
+        _app.CreateNewDocument(swDocumentTypes_e.swDocPART, partPath).Dispose()
+        _app.CloseDocument(partPath)
+        Dim app As ISWApplication = SWApplication.Instance
+        Dim listener As New EventRecorder()
+        DocumentOpenedEventManager.AddListener(app, listener)
+        Dim document = app.Open(partPath, False)
+        DocumentModifiedEventManager.AddListener(document, listener)
+        DocumentSavingEventManager.AddListener(document, listener)
+        DocumentDisposedEventManager.AddListener(document, listener)
+
+        CustomPropertyManagerExtensions.SetProperty(document.Model.Extension.CustomPropertyManager(""), "Colour", "Oak")
+        document.Save(partPath, False)
+        document.Close()
+        DocumentOpenedEventManager.RemoveListener(app, listener)
+
+        Assert.Equal({"DocumentOpenedEventManager", "DocumentModifiedEventManager", "DocumentSavingEventManager", "DocumentDisposedEventManager"}, listener.Received)
+        Dim forgotten = ListenBriefly(app)
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
+        Assert.False(forgotten.IsAlive)
+        app.Open(partPath, False).Close()
+    End Sub
+
+    <Runtime.CompilerServices.MethodImpl(Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Shared Function ListenBriefly(app As ISWApplication) As WeakReference
+        Dim listener As New EventRecorder()
+        DocumentOpenedEventManager.AddListener(app, listener)
+        Return New WeakReference(listener)
+    End Function
+
+    Private NotInheritable Class EventRecorder
+        Implements System.Windows.IWeakEventListener
+
+        Public ReadOnly Received As New List(Of String)
+
+        Public Function ReceiveWeakEvent(managerType As Type, sender As Object, e As EventArgs) As Boolean Implements System.Windows.IWeakEventListener.ReceiveWeakEvent
+            Received.Add(managerType.Name)
+            Return True
+        End Function
+    End Class
 End Class

@@ -25,6 +25,7 @@ Namespace Managed
             _model = model
             _eventWrapper = CreateEventWrapper()
             _eventWrapper.Attach()
+            HandleModify(True)
         End Sub
 
         ''' <summary>
@@ -55,9 +56,11 @@ Namespace Managed
             If model Is Nothing Then Throw New ArgumentNullException(NameOf(model))
             If model Is _model Then Return
             _eventWrapper.Dettach()
+            HandleModify(False)
             _model = model
             _eventWrapper = CreateEventWrapper()
             _eventWrapper.Attach()
+            HandleModify(True)
         End Sub
 
 #Region "Properties"
@@ -225,6 +228,27 @@ Namespace Managed
         Protected Overridable Sub OnSaving(e As DocumentSavingEventArgs)
             RaiseEvent Saving(Me, e)
         End Sub
+
+        ''' <summary>
+        ''' SolidWorks reports a change of the model: Modified is raised.
+        ''' </summary>
+        Private Function ModelModified() As Integer
+            RaiseEvent Modified(Me, EventArgs.Empty)
+            Return 0
+        End Function
+
+        Private Sub HandleModify(attach As Boolean)
+            If TypeOf _model Is PartDoc Then
+                Dim part = DirectCast(_model, PartDoc)
+                If attach Then AddHandler part.ModifyNotify, AddressOf ModelModified Else RemoveHandler part.ModifyNotify, AddressOf ModelModified
+            ElseIf TypeOf _model Is AssemblyDoc Then
+                Dim assembly = DirectCast(_model, AssemblyDoc)
+                If attach Then AddHandler assembly.ModifyNotify, AddressOf ModelModified Else RemoveHandler assembly.ModifyNotify, AddressOf ModelModified
+            ElseIf TypeOf _model Is DrawingDoc Then
+                Dim drawing = DirectCast(_model, DrawingDoc)
+                If attach Then AddHandler drawing.ModifyNotify, AddressOf ModelModified Else RemoveHandler drawing.ModifyNotify, AddressOf ModelModified
+            End If
+        End Sub
 #End Region
 
 #Region "IDisposable"
@@ -233,6 +257,7 @@ Namespace Managed
                 If disposing Then
                     RaiseEvent Disposing(Me, EventArgs.Empty)
                     _eventWrapper.Dettach()
+                    HandleModify(False)
                     RaiseEvent Disposed(Me, EventArgs.Empty)
                 End If
                 _disposedValue = True

@@ -264,9 +264,14 @@ namespace SolidWorks.Interop.sldworks
             return plane == null ? null : Add("SurfaceCut", "SurfaceCut", "plane=" + plane.Name + ";flip=" + Flip);
         }
 
+        // The selected bodies moved: the feature keeps the translation, rotation point and angles.
         public Feature InsertMoveCopyBody2(double TransX, double TransY, double TransZ, double TransDist, double RotPointX, double RotPointY, double RotPointZ, double RotAngleX, double RotAngleY, double RotAngleZ, bool BCopy, int NumCopies)
         {
-            throw new NotSupportedException("Moving bodies is not in the stand-in.");
+            var bodies = document.Selection.Items.OfType<BodyImpl>().Select(b => b.Name).ToList();
+            if (bodies.Count == 0)
+                return null;
+            return Add("Body-Move/Copy", "MoveCopyBody", "bodies=" + string.Join(",", bodies) + ";translation=" + Vec.Format(new[] { TransX, TransY, TransZ })
+                + ";rotationPoint=" + Vec.Format(new[] { RotPointX, RotPointY, RotPointZ }) + ";angles=" + Vec.Format(new[] { RotAngleX, RotAngleY, RotAngleZ }));
         }
     }
 

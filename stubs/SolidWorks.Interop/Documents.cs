@@ -413,9 +413,15 @@ namespace SolidWorks.Interop.sldworks
             return bodies.Length == 0 ? null : bodies;
         }
 
+        // A new part, the mirror image of this one about the selected plane, becomes the active
+        // document.
         public void MirrorPart()
         {
-            throw new NotSupportedException("Mirroring is not in the stand-in.");
+            var plane = Selection.Items.OfType<FeatureImpl>().FirstOrDefault(f => f.TypeName == "RefPlane");
+            if (plane == null)
+                return;
+            var mirror = application.AddNew(swDocumentTypes_e.swDocPART, "Mirror" + GetTitle());
+            mirror.Features.Add(new FeatureImpl(mirror, "Mirror-" + GetTitle(), "MirrorStock", "part=" + GetPathName() + ";plane=" + plane.Name));
         }
     }
 

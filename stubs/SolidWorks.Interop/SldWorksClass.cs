@@ -100,6 +100,14 @@ namespace SolidWorks.Interop.sldworks
                 handler();
         }
 
+        // A new, unsaved document of the given type and title, made active.
+        internal ModelDocument AddNew(swDocumentTypes_e type, string title)
+        {
+            var document = Create(type, null, title, new DocumentFile { Type = type }, false);
+            Add(document);
+            return document;
+        }
+
         private void Add(ModelDocument document)
         {
             document.Visible = !hiddenTypes.Contains(document.DocumentType);

@@ -119,6 +119,24 @@ Public Class SolidWorksJobsTest
     End Sub
 
     <Fact>
+    Public Sub PartsAreMirroredAndTheirBodiesMoved()
+        Dim article = Path.Combine(Path.GetDirectoryName(ImporterFilesTest.SamplePath), "Articles", "40100720.sldprt")
+        Using original = CType(_app.OpenDocument(article, False), SolidPart)
+            Using mirrored = _app.CreateMirroredPart(original, original.GetPlane(StandardPlane.Right))
+                Assert.Same(mirrored.Model, _app.GetModel())
+                Assert.Equal("MirrorStock", CType(mirrored.GetFeatureByName("Mirror-40100720.sldprt"), Feature).GetTypeName2())
+                _app.CloseDocument(mirrored.Model)
+            End Using
+
+            Dim shift = CType(_app.SldWorks.GetMathUtility(), MathUtility).CreateTransform(New Double() {1, 0, 0, 0, 1, 0, 0, 0, 1, 0.1, 0, 0, 1, 0, 0, 0})
+            Assert.Equal("Body-Move/Copy1", original.TransformBodies(CType(shift, MathTransform)).Name)
+            original.Save(_sw.PathOf("moved.sldprt"), True)
+            Assert.Contains("Feature: Body-Move/Copy1|MoveCopyBody|bodies=Boss-Extrude1;translation=0,0,0;rotationPoint=-0.1,0,0;angles=0,0,0", File.ReadAllLines(_sw.PathOf("moved.sldprt")))
+            _app.CloseDocument(original.Model)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DocumentEventsReachWeakListenersThatStayCollectable()
         Dim partPath As String = _sw.PathOf("events.sldprt")
         _app.CreateNewDocument(swDocumentTypes_e.swDocPART, partPath).Dispose()

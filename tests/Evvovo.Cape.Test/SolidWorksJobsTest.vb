@@ -137,6 +137,27 @@ Public Class SolidWorksJobsTest
     End Sub
 
     <Fact>
+    Public Sub DocumentsReloadFromTheirFileAndTheApplicationRestartsAsItWas()
+        Using part = _app.CreateNewDocument(swDocumentTypes_e.swDocPART, _sw.PathOf("reload.sldprt"))
+            CustomPropertyManagerExtensions.SetProperty(part.Model.Extension.CustomPropertyManager(""), "Unsaved", "yes")
+            Assert.Equal(swComponentReloadError_e.swReloadOkay, part.Reload())
+            Assert.Null(CustomPropertyManagerExtensions.GetProperty(part.Model.Extension.CustomPropertyManager(""), "Unsaved"))
+            _app.CloseDocument(part.Model)
+        End Using
+
+        Using restarting As New SolidApplication(True, True)
+            restarting.SldWorks.FrameState = 2
+            Dim before = restarting.SldWorks
+            restarting.Restart()
+            Assert.NotSame(before, restarting.SldWorks)
+            Assert.Equal({2, 1}, {restarting.SldWorks.FrameState, If(restarting.SldWorks.Visible, 1, 0)})
+            restarting.Close()
+        End Using
+        ' The fixture's SolidWorks is the running one again.
+        Global.ComRuntime.ComRuntime.RegisterActiveObject("SldWorks.Application", _app.SldWorks)
+    End Sub
+
+    <Fact>
     Public Sub DocumentEventsReachWeakListenersThatStayCollectable()
         Dim partPath As String = _sw.PathOf("events.sldprt")
         _app.CreateNewDocument(swDocumentTypes_e.swDocPART, partPath).Dispose()

@@ -25,6 +25,8 @@ namespace SolidWorks.Interop.sldworks
         public readonly List<KeyValuePair<string, int>> Sheets = new List<KeyValuePair<string, int>>();
         // Preview pictures: format ("png" or "bmp") -> bytes.
         public readonly Dictionary<string, byte[]> Previews = new Dictionary<string, byte[]>();
+        // Third-party storage streams: name -> bytes.
+        public readonly Dictionary<string, byte[]> Storages = new Dictionary<string, byte[]>();
         // The version of the SolidWorks that saved the file.
         public int Version;
 
@@ -82,6 +84,9 @@ namespace SolidWorks.Interop.sldworks
                     case "Preview":
                         file.Previews[parts[0]] = Convert.FromBase64String(parts[1]);
                         break;
+                    case "Storage":
+                        file.Storages[parts[0]] = Convert.FromBase64String(parts[1]);
+                        break;
                     case "Version":
                         file.Version = int.Parse(parts[0], CultureInfo.InvariantCulture);
                         break;
@@ -99,6 +104,7 @@ namespace SolidWorks.Interop.sldworks
             lines.AddRange(Properties.Select(p => "Property: " + p.Configuration + "|" + p.Name + "|" + p.Type.ToString(CultureInfo.InvariantCulture) + "|" + p.Value));
             lines.AddRange(Sheets.Select(p => "Sheet: " + p.Key + "|" + p.Value.ToString(CultureInfo.InvariantCulture)));
             lines.AddRange(Previews.Select(p => "Preview: " + p.Key + "|" + Convert.ToBase64String(p.Value)));
+            lines.AddRange(Storages.Select(p => "Storage: " + p.Key + "|" + Convert.ToBase64String(p.Value)));
             File.WriteAllLines(path, lines);
         }
     }

@@ -20,6 +20,8 @@ namespace SolidWorks.Interop.sldworks
         internal readonly List<FeatureImpl> Features = new List<FeatureImpl>();
         internal readonly List<ConfigurationImpl> Configurations = new List<ConfigurationImpl>();
         internal readonly List<PropertyData> Properties = new List<PropertyData>();
+        internal readonly Dictionary<string, byte[]> Storages = new Dictionary<string, byte[]>();
+        private readonly Dictionary<string, StorageStream> openStorages = new Dictionary<string, StorageStream>();
         internal readonly SelectionManagerImpl Selection = new SelectionManagerImpl();
         private readonly ModelViewImpl view = new ModelViewImpl();
         private readonly FeatureManagerImpl featureManager;
@@ -63,6 +65,9 @@ namespace SolidWorks.Interop.sldworks
                 Configurations.Add(new ConfigurationImpl(this, name));
             ActiveConfiguration = Configurations[0];
             Properties.AddRange(content.Properties);
+            Storages.Clear();
+            foreach (var storage in content.Storages)
+                Storages[storage.Key] = storage.Value;
             LoadComponents(content);
         }
 
@@ -84,6 +89,8 @@ namespace SolidWorks.Interop.sldworks
             content.Configurations.AddRange(Configurations.Select(c => c.Name));
             content.Features.AddRange(Features.Select(f => new FeatureData(f.Name, f.TypeName, f.Parameters)));
             content.Properties.AddRange(Properties);
+            foreach (var storage in Storages)
+                content.Storages[storage.Key] = storage.Value;
             SaveComponents(content);
             return content;
         }
@@ -214,14 +221,31 @@ namespace SolidWorks.Interop.sldworks
             return preferences.TryGetValue(key, out value) ? (T)value : fallback;
         }
 
+        // A stream of the document's storage: empty for writing, its saved bytes for reading
+        // (none when it was never written).
         public object IGet3rdPartyStorage(string StreamName, bool IsStoring)
         {
-            throw new NotSupportedException("Third-party storage is not in the stand-in.");
+            byte[] saved = null;
+            if (!IsStoring && !Storages.TryGetValue(StreamName, out saved))
+                return null;
+            var stream = new StorageStream(IsStoring ? new byte[0] : saved);
+            openStorages[StreamName] = stream;
+            return stream;
         }
 
+        // What was written goes into the document, which keeps it when saved.
         public bool IRelease3rdPartyStorage(string StreamName)
         {
-            throw new NotSupportedException("Third-party storage is not in the stand-in.");
+            StorageStream stream;
+            if (!openStorages.TryGetValue(StreamName, out stream))
+                return false;
+            openStorages.Remove(StreamName);
+            if (stream.Written)
+            {
+                Storages[StreamName] = stream.ToArray();
+                RaiseModify();
+            }
+            return true;
         }
 
         public bool IsExploded()

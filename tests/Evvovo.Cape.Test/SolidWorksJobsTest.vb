@@ -158,6 +158,24 @@ Public Class SolidWorksJobsTest
     End Sub
 
     <Fact>
+    Public Sub ThirdPartyStorageIsWrittenSavedWithTheDocumentAndReadBack()
+        Dim partPath As String = _sw.PathOf("storage.sldprt")
+        Using part = _app.CreateNewDocument(swDocumentTypes_e.swDocPART, partPath)
+            Assert.Null(part.Get3rdPartyStorage("Cabinet", False))
+            Using stream = part.Get3rdPartyStorage("Cabinet", True)
+                Dim data = Text.Encoding.UTF8.GetBytes("cabinet 4711")
+                stream.Write(data, 0, data.Length)
+            End Using
+            part.Save()
+            _app.CloseDocument(part.Model)
+        End Using
+        Using reopened = _app.OpenDocument(partPath), reader As New StreamReader(reopened.Get3rdPartyStorage("Cabinet", False))
+            Assert.Equal("cabinet 4711", reader.ReadToEnd())
+            _app.CloseDocument(reopened.Model)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DocumentEventsReachWeakListenersThatStayCollectable()
         Dim partPath As String = _sw.PathOf("events.sldprt")
         _app.CreateNewDocument(swDocumentTypes_e.swDocPART, partPath).Dispose()

@@ -347,14 +347,19 @@ namespace SolidWorks.Interop.sldworks
             return new CustomPropertyManagerImpl(this, ConfigName ?? string.Empty);
         }
 
+        // A feature is referred to by its name; a deleted one is no longer found.
         public object GetObjectByPersistReference3(object PersistId, out int ErrorCode)
         {
-            throw new NotSupportedException("Persistent references are not in the stand-in.");
+            var text = System.Text.Encoding.UTF8.GetString((byte[])PersistId);
+            var feature = text.StartsWith("feature:", StringComparison.Ordinal) ? Features.FirstOrDefault(f => f.Name == text.Substring(8)) : null;
+            ErrorCode = (int)(feature == null ? swPersistReferencedObjectStates_e.swPersistReferencedObject_Deleted : swPersistReferencedObjectStates_e.swPersistReferencedObject_Ok);
+            return feature;
         }
 
         public object GetPersistReference3(object Dispatch)
         {
-            throw new NotSupportedException("Persistent references are not in the stand-in.");
+            var feature = Dispatch as FeatureImpl;
+            return feature == null || !Features.Contains(feature) ? null : System.Text.Encoding.UTF8.GetBytes("feature:" + feature.Name);
         }
 
         public bool SaveAs(string Name, int Version, int Options, object ExportData, ref int Errors, ref int Warnings)

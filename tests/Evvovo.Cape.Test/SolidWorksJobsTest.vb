@@ -176,6 +176,22 @@ Public Class SolidWorksJobsTest
     End Sub
 
     <Fact>
+    Public Sub PersistentReferencesResolveBackToTheirObject()
+        Using part = CType(_app.CreateNewDocument(swDocumentTypes_e.swDocPART), SolidPart)
+            Dim top = part.GetPlane(StandardPlane.Top)
+            Dim reference = PersistentReference.Create(part, top)
+            Dim state As swPersistReferencedObjectStates_e
+
+            Assert.Same(top, reference.Resolve(part, state))
+            Assert.Equal(swPersistReferencedObjectStates_e.swPersistReferencedObject_Ok, state)
+            Assert.Same(top, PersistentReference.Create(reference.ToString()).Resolve(part))
+            Assert.NotEqual(reference, PersistentReference.Create(part, part.GetPlane(StandardPlane.Front)))
+            Assert.Same(top, New SolidPersistentReference(Of Feature)(part, top).GetReferenceObject(part.Model, state))
+            _app.CloseDocument(part.Model)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DocumentEventsReachWeakListenersThatStayCollectable()
         Dim partPath As String = _sw.PathOf("events.sldprt")
         _app.CreateNewDocument(swDocumentTypes_e.swDocPART, partPath).Dispose()

@@ -571,9 +571,29 @@ namespace SolidWorks.Interop.sldworks
 
         public object ActiveDrawingView { get { return null; } }
 
+        internal readonly List<SheetImpl> Sheets = new List<SheetImpl>();
+        private SheetImpl currentSheet;
+
+        // Its sheets with their paper sizes; a new drawing has one.
+        protected override void LoadComponents(DocumentFile content)
+        {
+            Sheets.Clear();
+            Sheets.AddRange(content.Sheets.DefaultIfEmpty(new KeyValuePair<string, int>("Sheet1", 0)).Select(s => new SheetImpl(s.Key, s.Value)));
+            currentSheet = Sheets[0];
+        }
+
+        protected override void SaveComponents(DocumentFile content)
+        {
+            content.Sheets.AddRange(Sheets.Select(s => new KeyValuePair<string, int>(s.Name, s.PaperSize)));
+        }
+
         public bool ActivateSheet(string Name)
         {
-            throw new NotSupportedException("Drawing sheets are not in the stand-in.");
+            var sheet = Sheets.FirstOrDefault(s => s.Name == Name);
+            if (sheet == null)
+                return false;
+            currentSheet = sheet;
+            return true;
         }
 
         public void EditSheet()
@@ -587,17 +607,58 @@ namespace SolidWorks.Interop.sldworks
 
         public object GetCurrentSheet()
         {
-            throw new NotSupportedException("Drawing sheets are not in the stand-in.");
+            return currentSheet;
         }
 
+        // The current sheet comes first, as a view of its own; the stand-in's sheets hold no
+        // drawing views.
         public object GetFirstView()
         {
-            return null;
+            return new ViewImpl { Name = currentSheet.Name };
         }
 
         public object GetSheetNames()
         {
-            throw new NotSupportedException("Drawing sheets are not in the stand-in.");
+            return Sheets.Select(s => s.Name).ToArray();
         }
+    }
+
+    // A drawing sheet: its name, paper size and the anchors of its tables (at the sheet's origin
+    // until moved).
+    internal sealed class SheetImpl : Sheet
+    {
+        private readonly Dictionary<int, TableAnchorImpl> anchors = new Dictionary<int, TableAnchorImpl>();
+
+        public SheetImpl(string name, int paperSize)
+        {
+            Name = name;
+            PaperSize = paperSize;
+        }
+
+        public readonly string Name;
+        public readonly int PaperSize;
+
+        public string GetName() { return Name; }
+        public object GetProperties() { throw new NotSupportedException("Sheet properties are not in the stand-in."); }
+
+        public TableAnchor TableAnchor(int Type)
+        {
+            TableAnchorImpl anchor;
+            if (!anchors.TryGetValue(Type, out anchor))
+                anchors[Type] = anchor = new TableAnchorImpl();
+            return anchor;
+        }
+    }
+
+    internal sealed class TableAnchorImpl : TableAnchor
+    {
+        public object Position { get; set; } = new double[3];
+    }
+
+    internal sealed class ViewImpl : View
+    {
+        public bool FocusLocked { get; set; }
+        public string Name { get; set; }
+        public object GetNextView() { return null; }
     }
 }

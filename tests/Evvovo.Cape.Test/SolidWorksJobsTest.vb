@@ -192,6 +192,32 @@ Public Class SolidWorksJobsTest
     End Sub
 
     <Fact>
+    Public Sub DrawingSheetsAndViewsAreWalkedAndTableAnchorsPutBack()
+        File.WriteAllLines(_sw.PathOf("sheets.slddrw"), {"SolidWorks stand-in document", "Type: swDocDRAWING", "Sheet: Front|0", "Sheet: Back|0"})
+        Using drawing = CType(_app.OpenDocument(_sw.PathOf("sheets.slddrw")), SolidDrawing)
+            Dim visited As New List(Of String)
+            Using sheets As New SolidSheetEnumerator(drawing, True)
+                While sheets.MoveNext()
+                    visited.Add(sheets.SheetNumber & " " & drawing.GetActiveSheetName())
+                End While
+            End Using
+            Assert.Equal({"1 Front", "2 Back"}, visited)
+            Assert.Equal(1, drawing.GetActiveSheetNumber())
+            Using views As New SolidViewEnumerator(drawing, True)
+                Assert.True(views.MoveNext())
+                Assert.Equal("Front", views.Current.Name)
+            End Using
+
+            Dim sheet = CType(drawing.Drawing.GetCurrentSheet(), Sheet)
+            Dim anchors = TableAnchors.Create(sheet)
+            sheet.TableAnchor(swTableAnnotationType_e.swTableAnnotation_General).Position = New Double() {0.1, 0.2, 0}
+            anchors.Apply(sheet)
+            Assert.Equal(New Double() {0, 0, 0}, sheet.TableAnchor(swTableAnnotationType_e.swTableAnnotation_General).Position)
+            _app.CloseDocument(drawing.Model)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DocumentEventsReachWeakListenersThatStayCollectable()
         Dim partPath As String = _sw.PathOf("events.sldprt")
         _app.CreateNewDocument(swDocumentTypes_e.swDocPART, partPath).Dispose()

@@ -368,18 +368,84 @@ namespace SolidWorks.Interop.sldworks
             return new object[] { CreateLine(X1, Y1, 0, X2, Y1, 0), CreateLine(X2, Y1, 0, X2, Y2, 0), CreateLine(X2, Y2, 0, X1, Y2, 0), CreateLine(X1, Y2, 0, X1, Y1, 0) };
         }
 
-        public int GetSketchBlockDefinitionCount() { return 0; }
-        public object GetSketchBlockDefinitions() { return null; }
+        // Block instances are features of the document; a definition stands for the instances
+        // of one block file.
+        private IEnumerable<SketchBlockDefinitionImpl> Definitions()
+        {
+            return document.Features.Where(f => f.TypeName == SketchBlockInstanceImpl.TypeName)
+                .Select(f => FeatureParameters.Get(f.Parameters, "file")).Distinct(StringComparer.OrdinalIgnoreCase)
+                .Select(file => new SketchBlockDefinitionImpl(document, file));
+        }
+
+        public int GetSketchBlockDefinitionCount() { return Definitions().Count(); }
+
+        public object GetSketchBlockDefinitions()
+        {
+            var definitions = Definitions().Cast<object>().ToArray();
+            return definitions.Length == 0 ? null : definitions;
+        }
 
         public SketchBlockInstance InsertSketchBlockInstance(object Definition, MathPoint InsertionPoint, double Scale, double Angle)
         {
-            throw new NotSupportedException("Sketch blocks are not in the stand-in.");
+            return ((SketchBlockDefinitionImpl)Definition).AddInstance(InsertionPoint, Scale, Angle);
         }
 
         public SketchBlockDefinition MakeSketchBlockFromFile(MathPoint InsertionPoint, string FileName, bool LinkToFile, double Scale, double Angle)
         {
-            throw new NotSupportedException("Sketch blocks are not in the stand-in.");
+            if (!System.IO.File.Exists(FileName))
+                return null;
+            var definition = new SketchBlockDefinitionImpl(document, FileName);
+            definition.AddInstance(InsertionPoint, Scale, Angle);
+            return definition;
         }
+    }
+
+    internal sealed class SketchBlockDefinitionImpl : SketchBlockDefinition
+    {
+        private readonly ModelDocument document;
+
+        public SketchBlockDefinitionImpl(ModelDocument document, string fileName)
+        {
+            this.document = document;
+            FileName = fileName;
+        }
+
+        public string FileName { get; private set; }
+
+        private IEnumerable<FeatureImpl> Instances()
+        {
+            return document.Features.Where(f => f.TypeName == SketchBlockInstanceImpl.TypeName && string.Equals(FeatureParameters.Get(f.Parameters, "file"), FileName, StringComparison.OrdinalIgnoreCase));
+        }
+
+        public object GetInstances()
+        {
+            var instances = Instances().Select(f => (object)new SketchBlockInstanceImpl(f)).ToArray();
+            return instances.Length == 0 ? null : instances;
+        }
+
+        // A new instance, named after the block and numbered on.
+        internal SketchBlockInstance AddInstance(MathPoint point, double scale, double angle)
+        {
+            var name = System.IO.Path.GetFileNameWithoutExtension(FileName) + "-" + (Instances().Count() + 1);
+            var feature = new FeatureImpl(document, name, SketchBlockInstanceImpl.TypeName, "file=" + FileName + ";point=" + Vec.Format((double[])point.ArrayData)
+                + ";scale=" + scale.ToString("R", CultureInfo.InvariantCulture) + ";angle=" + angle.ToString("R", CultureInfo.InvariantCulture));
+            document.Features.Add(feature);
+            document.RaiseModify();
+            return new SketchBlockInstanceImpl(feature);
+        }
+    }
+
+    internal sealed class SketchBlockInstanceImpl : SketchBlockInstance
+    {
+        internal const string TypeName = "SketchBlockInst";
+        private readonly FeatureImpl feature;
+
+        public SketchBlockInstanceImpl(FeatureImpl feature)
+        {
+            this.feature = feature;
+        }
+
+        public string Name { get { return feature.Name; } set { feature.Name = value; } }
     }
 
     internal sealed class CustomPropertyManagerImpl : CustomPropertyManager

@@ -639,7 +639,8 @@ namespace SolidWorks.Interop.sldworks
         public readonly int PaperSize;
 
         public string GetName() { return Name; }
-        public object GetProperties() { throw new NotSupportedException("Sheet properties are not in the stand-in."); }
+        // Paper size, template, scale 1:1 (the stand-in's sheets are not scaled), first angle.
+        public object GetProperties() { return new double[] { PaperSize, 0, 1, 1, 0 }; }
 
         public TableAnchor TableAnchor(int Type)
         {

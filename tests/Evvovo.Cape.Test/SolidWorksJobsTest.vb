@@ -218,6 +218,26 @@ Public Class SolidWorksJobsTest
     End Sub
 
     <Fact>
+    Public Sub SketchBlocksAreInsertedFromAFileAndTheirDefinitionReused()
+        Dim blockPath As String = _sw.PathOf("hinge.sldblk")
+        File.WriteAllText(blockPath, "block")
+        Dim drawingPath As String = _sw.PathOf("blocks.slddrw")
+        Dim at = CType(CType(_app.SldWorks.GetMathUtility(), MathUtility).CreatePoint(New Double() {0.1, 0.1, 0}), MathPoint)
+        Using drawing = _app.CreateNewDocument(swDocumentTypes_e.swDocDRAWING, drawingPath), blocks As New BlockManager(drawing)
+            Assert.Equal({"hinge-1", "hinge-2"}, {blocks.InsertBlock(blockPath, at).Name, blocks.InsertBlock(blockPath, at, 2).Name})
+            Assert.Single(blocks.Definitions)
+            Assert.Throws(Of FileNotFoundException)(Function() blocks.InsertBlock(_sw.PathOf("missing.sldblk"), at))
+            drawing.Save()
+            _app.CloseDocument(drawing.Model)
+        End Using
+        Using reopened = _app.OpenDocument(drawingPath), blocks As New BlockManager(reopened)
+            Assert.Equal(blockPath, blocks.GetDefinitionFor(blockPath).FileName)
+            Assert.Equal("hinge-3", blocks.InsertBlock(blockPath, at).Name)
+            _app.CloseDocument(reopened.Model)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub DocumentEventsReachWeakListenersThatStayCollectable()
         Dim partPath As String = _sw.PathOf("events.sldprt")
         _app.CreateNewDocument(swDocumentTypes_e.swDocPART, partPath).Dispose()

@@ -238,6 +238,31 @@ Public Class SolidWorksJobsTest
     End Sub
 
     <Fact>
+    Public Sub ApplicationAndFileEventsReachTheirListeners()
+        Dim app As ISWApplication = SWApplication.Instance
+        Dim seen As New List(Of String)
+        Dim events As New SWAppEventHandler(app, swAppNotify_e.swAppFileNewNotify2, swAppNotify_e.swAppFileOpenPreNotify, swAppNotify_e.swAppFileOpenPostNotify)
+        AddHandler events.NewDocumentOpened, Sub(sender, e) seen.Add("new " & e.DocumentType.ToString())
+        AddHandler events.DocumentOpening, Sub(sender, e) seen.Add("opening " & Path.GetFileName(e.Path))
+        AddHandler events.DocumentOpened, Sub(sender, e) seen.Add("opened " & Path.GetFileName(e.Path))
+        Dim loads As New SWLoadListener(app)
+        AddHandler loads.DocumentLoaded, Sub(sender, e) seen.Add("loaded " & e.Title)
+        Dim opens As New SWOpenAdapter(app)
+        AddHandler opens.DocumentOpened, Sub(sender, e) seen.Add("adapter " & Path.GetFileName(e.Path))
+
+        Using part = _app.CreateNewDocument(swDocumentTypes_e.swDocPART, _sw.PathOf("first.sldprt"))
+            AddHandler part.FileSaving, Sub(sender, e) e.SetFileName(_sw.PathOf("chosen.sldprt"))
+            part.Save(_sw.PathOf("requested.sldprt"))
+            _app.CloseDocument(part.Model)
+        End Using
+        _app.OpenDocument(_sw.PathOf("chosen.sldprt")).Dispose()
+
+        Assert.False(File.Exists(_sw.PathOf("requested.sldprt")))
+        Assert.Equal({"new swDocPART", "opening chosen.sldprt", "loaded chosen.sldprt", "opened chosen.sldprt", "adapter chosen.sldprt"}, seen)
+        _app.CloseDocument(_sw.PathOf("chosen.sldprt"))
+    End Sub
+
+    <Fact>
     Public Sub DocumentEventsReachWeakListenersThatStayCollectable()
         Dim partPath As String = _sw.PathOf("events.sldprt")
         _app.CreateNewDocument(swDocumentTypes_e.swDocPART, partPath).Dispose()

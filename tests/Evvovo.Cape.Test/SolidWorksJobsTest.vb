@@ -215,6 +215,12 @@ Public Class SolidWorksJobsTest
             Assert.Equal(New Double() {0, 0, 0}, sheet.TableAnchor(swTableAnnotationType_e.swTableAnnotation_General).Position)
             _app.CloseDocument(drawing.Model)
         End Using
+
+        Dim managed = SWApplication.Instance.Open(_sw.PathOf("sheets.slddrw"), False)
+        Dim before = managed.Model
+        Assert.True(managed.Reload(False, True))
+        Assert.NotSame(before, managed.Model)
+        managed.Close()
     End Sub
 
     <Fact>

@@ -33,7 +33,7 @@ Namespace Managed
            discardChanges As Boolean) As Boolean
             ' Bit 1 requests read-only, bit 2 discards changes; both True give 3.
             Dim options As Integer = If(asReadOnly, 1, 0) Or If(discardChanges, 2, 0)
-            Return (Reload(options) <> 0)
+            Return (Reload(options) = 0)
         End Function
 
         ''' <summary>

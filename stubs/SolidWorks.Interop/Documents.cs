@@ -332,7 +332,7 @@ namespace SolidWorks.Interop.sldworks
 
         public void EditSketch()
         {
-            throw new NotSupportedException("Sketching is not in the stand-in yet.");
+            throw new NotSupportedException("Editing an existing sketch is not in the stand-in.");
         }
 
         public void ViewZoomtofit2()

@@ -20,7 +20,10 @@ Public Class SolidAssembly
         _assembly = assembly
     End Sub
 
-    Private ReadOnly _assembly As AssemblyDoc
+    ''' <summary>
+    ''' WithEvents lets the Handles clauses below subscribe to this AssemblyDoc, as SolidPart does.
+    ''' </summary>
+    Private WithEvents _assembly As AssemblyDoc
 
     <DebuggerBrowsable(DebuggerBrowsableState.Never)>
     Public ReadOnly Property Assembly As AssemblyDoc
@@ -60,4 +63,31 @@ Public Class SolidAssembly
         End If
         Return result.Cast(Of Component2)().ToArray()
     End Function
+#Region "Events i.e. DocumentEvents_Event"
+
+    Private Function _assembly_FileSaveAsNotify2(FileName As String) As Integer Handles _assembly.FileSaveAsNotify2
+        Dim args As New Managed.Events.DocumentSavingEventArgs(FileName, True)
+        OnFileSaving(args)
+
+        ' As for parts, a path changed by a handler is handed to SolidWorks.
+        If FileName <> args.Path Then
+            Model.SetSaveAsFileName(args.Path)
+            Return 1
+        Else
+            Return 0
+        End If
+    End Function
+
+    Private Function _assembly_FileSaveNotify(FileName As String) As Integer Handles _assembly.FileSaveNotify
+        OnFileSaving(New Managed.Events.DocumentSavingEventArgs(FileName, False))
+        Return 0
+    End Function
+
+    Private Function _assembly_FileSavePostNotify(saveType As Integer, FileName As String) As Integer Handles _assembly.FileSavePostNotify
+        OnFileSaved(New Managed.Events.DocumentSavedEventArgs(CType(saveType, swFileSaveTypes_e), FileName))
+        Return 0
+    End Function
+
+#End Region
+
 End Class

@@ -467,9 +467,15 @@ namespace SolidWorks.Interop.sldworks
 
         public event DAssemblyDocEvents_DestroyNotify2EventHandler DestroyNotify2;
         public event DAssemblyDocEvents_ModifyNotifyEventHandler ModifyNotify;
+        public event DAssemblyDocEvents_FileSaveNotifyEventHandler FileSaveNotify;
+        public event DAssemblyDocEvents_FileSaveAsNotify2EventHandler FileSaveAsNotify2;
+        public event DAssemblyDocEvents_FileSavePostNotifyEventHandler FileSavePostNotify;
 
         internal override int RaiseDestroy(int destroyType) { var h = DestroyNotify2; return h == null ? 0 : h(destroyType); }
         internal override void RaiseModify() { var h = ModifyNotify; if (h != null) h(); }
+        internal override int RaiseFileSave(string fileName) { var h = FileSaveNotify; return h == null ? 0 : h(fileName); }
+        internal override int RaiseFileSaveAs(string fileName) { var h = FileSaveAsNotify2; return h == null ? 0 : h(fileName); }
+        internal override void RaiseFileSavePost(int saveType, string fileName) { var h = FileSavePostNotify; if (h != null) h(saveType, fileName); }
 
         protected override void LoadComponents(DocumentFile content)
         {

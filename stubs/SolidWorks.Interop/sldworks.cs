@@ -22,11 +22,17 @@ namespace SolidWorks.Interop.sldworks
 
     public delegate int DAssemblyDocEvents_DestroyNotify2EventHandler(int DestroyType);
     public delegate int DAssemblyDocEvents_ModifyNotifyEventHandler();
+    public delegate int DAssemblyDocEvents_FileSaveNotifyEventHandler(string FileName);
+    public delegate int DAssemblyDocEvents_FileSaveAsNotify2EventHandler(string FileName);
+    public delegate int DAssemblyDocEvents_FileSavePostNotifyEventHandler(int saveType, string FileName);
 
     public interface AssemblyDoc : IAssemblyDoc
     {
         event DAssemblyDocEvents_DestroyNotify2EventHandler DestroyNotify2;
         event DAssemblyDocEvents_ModifyNotifyEventHandler ModifyNotify;
+        event DAssemblyDocEvents_FileSaveNotifyEventHandler FileSaveNotify;
+        event DAssemblyDocEvents_FileSaveAsNotify2EventHandler FileSaveAsNotify2;
+        event DAssemblyDocEvents_FileSavePostNotifyEventHandler FileSavePostNotify;
     }
 
     public interface IAttribute

@@ -256,16 +256,16 @@ Public Class SolidWorksJobsTest
         Dim opens As New SWOpenAdapter(app)
         AddHandler opens.DocumentOpened, Sub(sender, e) seen.Add("adapter " & Path.GetFileName(e.Path))
 
-        Using part = _app.CreateNewDocument(swDocumentTypes_e.swDocPART, _sw.PathOf("first.sldprt"))
-            AddHandler part.FileSaving, Sub(sender, e) e.SetFileName(_sw.PathOf("chosen.sldprt"))
-            part.Save(_sw.PathOf("requested.sldprt"))
-            _app.CloseDocument(part.Model)
+        Using assembly = _app.CreateNewDocument(swDocumentTypes_e.swDocASSEMBLY, _sw.PathOf("first.sldasm"))
+            AddHandler assembly.FileSaving, Sub(sender, e) e.SetFileName(_sw.PathOf("chosen.sldasm"))
+            assembly.Save(_sw.PathOf("requested.sldasm"))
+            _app.CloseDocument(assembly.Model)
         End Using
-        _app.OpenDocument(_sw.PathOf("chosen.sldprt")).Dispose()
+        _app.OpenDocument(_sw.PathOf("chosen.sldasm")).Dispose()
 
-        Assert.False(File.Exists(_sw.PathOf("requested.sldprt")))
-        Assert.Equal({"new swDocPART", "opening chosen.sldprt", "loaded chosen.sldprt", "opened chosen.sldprt", "adapter chosen.sldprt"}, seen)
-        _app.CloseDocument(_sw.PathOf("chosen.sldprt"))
+        Assert.False(File.Exists(_sw.PathOf("requested.sldasm")))
+        Assert.Equal({"new swDocASSEMBLY", "opening chosen.sldasm", "loaded chosen.sldasm", "opened chosen.sldasm", "adapter chosen.sldasm"}, seen)
+        _app.CloseDocument(_sw.PathOf("chosen.sldasm"))
     End Sub
 
     <Fact>

@@ -34,6 +34,17 @@ namespace Evvovo.Cape.Common.Test
         }
 
         [Fact]
+        public void HashBagCountsTheValuesOfAnAddedPair()
+        {
+            var pairs = (ICollection<KeyValuePair<string, ICollection<int>>>)new HashBag<string, int>();
+            var pair = new KeyValuePair<string, ICollection<int>>("a", new List<int> { 1, 2 });
+            pairs.Add(pair);
+            Assert.Equal(2, ((HashBag<string, int>)pairs).Count);
+            Assert.True(pairs.Remove(pair));
+            Assert.Equal(0, ((HashBag<string, int>)pairs).Count);
+        }
+
+        [Fact]
         public void EmptyAndReadOnlyCollections()
         {
             Assert.Same(CollectionUtils.GetEmptyList<int>(), CollectionUtils.GetEmptyReadOnlyList<int>());
@@ -115,6 +126,15 @@ namespace Evvovo.Cape.Common.Test
             var set = new HashSet<int> { 1 };
             Assert.True(set.AddRange(new[] { 1, 2 }));
             Assert.False(set.AddRange(new[] { 2 }));
+        }
+
+        [Fact]
+        public void KeyedCollectionOfValuesBelowTheThresholdFindsNoMissingKey()
+        {
+            var numbers = new SimpleKeyedCollection<int, int>(EqualityComparer<int>.Default, 5, item => item) { 0, 1 };
+            int found;
+            Assert.False(numbers.TryGetValue(7, out found));
+            Assert.True(numbers.TryGetValue(0, out found));
         }
 
         private sealed class Value

@@ -134,6 +134,17 @@ namespace Evvovo.Cape.Common.Test
         }
 
         [Fact]
+        public void BinaryReader_ChecksTheMismatchingCharacterAsTheTerminatorStart()
+        {
+            var bytes = Encoding.UTF8.GetBytes("1aab2|rest");
+            using (var reader = new BinaryReader(new MemoryStream(bytes), Encoding.UTF8))
+            {
+                Assert.Equal("1a", reader.ReadTerminatedString("ab"));
+                Assert.Equal("2", reader.ReadTerminatedString("|"));
+            }
+        }
+
+        [Fact]
         public void FileAndDirectoryHousekeeping()
         {
             var source = Directory.CreateDirectory(Path.Combine(dir, "src"));

@@ -51,6 +51,14 @@ namespace Evvovo.Cape.Common.Test
         }
 
         [Fact]
+        public void TypeRefsEqualButForCaseHashAlike()
+        {
+            var typeRef = TypeRef.ForType(typeof(List<int>));
+            var set = new HashSet<TypeRef> { typeRef, new TypeRef(typeRef.AssemblyName.ToUpperInvariant(), typeRef.TypeName.ToLowerInvariant()) };
+            Assert.Single(set);
+        }
+
+        [Fact]
         public void TypeExtensionsAndReflectionUtils()
         {
             Assert.True(typeof(List<int>).IsOfType(typeof(IEnumerable<>)));

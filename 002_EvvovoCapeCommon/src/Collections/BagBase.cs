@@ -149,6 +149,7 @@ namespace Evvovo.Cape.Common.Collections
     void ICollection<KeyValuePair<TKey, ICollection<TValue>>>.Add(KeyValuePair<TKey, ICollection<TValue>> item)
     {
       this.valuesByKey.Add(item);
+      this.totalCount += item.Value.Count;
     }
 
     public virtual void Clear()

@@ -50,8 +50,16 @@ namespace Evvovo.Cape.Common.Collections
                 return Dictionary.TryGetValue(key, out value);
 
             // Resort to a slower approach emulating the dictionary
-            value = this.FirstOrDefault(item => Comparer.Equals(GetKeyForItem(item), key));
-            return value != null;
+            foreach (var item in this)
+            {
+                if (Comparer.Equals(GetKeyForItem(item), key))
+                {
+                    value = item;
+                    return true;
+                }
+            }
+            value = default(TItem);
+            return false;
         }
 
         /// <summary>

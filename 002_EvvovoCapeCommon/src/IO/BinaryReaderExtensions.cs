@@ -70,17 +70,19 @@ namespace Evvovo.Cape.Common.IO
                     }
                     else
                     {
-                        // On a mismatch the held-back prefix is written back; the current
-                        // character is then appended, not rechecked as a new terminator start. For
-                        // terminator "ab" and input "aab", the second 'a' is appended and the
-                        // terminator is never matched.
+                        // On a mismatch the held-back prefix is written back, and the current
+                        // character is checked as a new terminator start. For terminator "ab" and
+                        // input "aab", the first 'a' is appended and the terminator is matched.
                         if (pos > 0) // Not end of terminator string
                         {
                             // Partial string was a false alarm, so we add it to the final string,
                             sb.Append(terminator.Substring(0, pos));
                             pos = 0;
                         }
-                        sb.Append(input);
+                        if (input == terminator[0])
+                            pos = 1;
+                        else
+                            sb.Append(input);
                     }
                 }
             }

@@ -106,13 +106,12 @@ namespace Evvovo.Cape.Common.Reflection
         /// <inheritdoc/>
         public override int GetHashCode()
         {
-            // Hashes are case-sensitive while Equals ignores case, so references differing only in
-            // case can hash differently.
+            // Hashes ignore case as Equals does.
             int hash = 27;
             hash = (13 * hash)
-                + (AssemblyName != null ? AssemblyName.GetHashCode() : 0);
+                + (AssemblyName != null ? StringComparer.OrdinalIgnoreCase.GetHashCode(AssemblyName) : 0);
             hash = (17 * hash)
-                + (TypeName != null ? TypeName.GetHashCode() : 0);
+                + (TypeName != null ? StringComparer.OrdinalIgnoreCase.GetHashCode(TypeName) : 0);
             return hash;
         }
 

@@ -151,8 +151,8 @@ Friend NotInheritable Class ImportUtils
 
     Public Shared Function CreateAssembly(ctx As ImportContext, importedObject As IImportable, createPartsFunction As CreateAssemblyParts) As DocumentWrapper(Of SolidAssembly)
         If importedObject Is Nothing Then Throw New ArgumentNullException(NameOf(importedObject))
-        Dim assemblyPath = CreatePath(ctx, importedObject, ".sldasm")
-        Return CreateAssembly(ctx, assemblyPath, createPartsFunction)
+        ' The path is chosen once the parts are saved, so that none of them holds it.
+        Return CreateAssembly(ctx, Function() CreatePath(ctx, importedObject, ".sldasm"), createPartsFunction)
     End Function
 
 
@@ -163,11 +163,18 @@ Friend NotInheritable Class ImportUtils
     Public Shared Function CreateAssembly(ctx As ImportContext, savePath As String, createPartsFunction As CreateAssemblyParts) As DocumentWrapper(Of SolidAssembly)
         If ctx Is Nothing Then Throw New ArgumentNullException(NameOf(ctx))
         If String.IsNullOrEmpty(savePath) Then Throw New ArgumentException("Target path is null or empty.", NameOf(savePath))
+        Return CreateAssembly(ctx, Function() savePath, createPartsFunction)
+    End Function
+
+    Private Shared Function CreateAssembly(ctx As ImportContext, getSavePath As Func(Of String), createPartsFunction As CreateAssemblyParts) As DocumentWrapper(Of SolidAssembly)
+        If ctx Is Nothing Then Throw New ArgumentNullException(NameOf(ctx))
         If createPartsFunction Is Nothing Then Throw New ArgumentNullException(NameOf(createPartsFunction))
         Dim newAssembly = SolidWorksUtils.CreateNewAssembly(ctx.BxfContext)
         Dim insertParts = createPartsFunction(ctx)
         If ctx.IsCanceled Then Return newAssembly
         If insertParts IsNot Nothing Then
+            ' The parts are enumerated once: the sequence imports them as it runs.
+            insertParts = insertParts.ToArray()
             Dim infos = ImportedComponentInstance.ToComponentInfos(insertParts)
             If infos.Length > 0 Then
                 Dim newComponents = newAssembly.Value.InsertComponents(infos)
@@ -177,7 +184,7 @@ Friend NotInheritable Class ImportUtils
                 MarshalUtils.ReleaseComList(newComponents)
             End If
         End If
-        newAssembly.SaveTo(savePath)
+        newAssembly.SaveTo(getSavePath())
         Return newAssembly
     End Function
 

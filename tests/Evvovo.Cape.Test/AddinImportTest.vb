@@ -141,6 +141,25 @@ Public Class AddinImportTest
     End Sub
 
     <Fact>
+    Public Sub EachNodeOfTheSceneIsImportedOnce()
+        _app.FileOpen(WriteSample("TwoNodes", "</node>", "</node><node><transformations><transformation translation=""2000 0 0"" /></transformations></node>"))
+        CloseStatusWindow()
+
+        Assert.Equal({"Node (1).sldasm", "Node.sldasm", "TwoNodes.sldasm"}, Directory.GetFiles(Imported("TwoNodes", ""), "*.sldasm").Select(Function(f) Path.GetFileName(f)).Where(Function(f) Not f.StartsWith("FU")).OrderBy(Function(f) f))
+        Assert.Equal({$"Component: {Imported("TwoNodes", "Node.sldasm")}|1,0,0,0,1,0,0,0,1,0,0,0,1,0,0,0", $"Component: {Imported("TwoNodes", "Node (1).sldasm")}|1,0,0,0,1,0,0,0,1,0,0,0,1,0,0,0"},
+                     File.ReadAllLines(Imported("TwoNodes", "TwoNodes.sldasm")).Where(Function(l) l.StartsWith("Component: ")))
+    End Sub
+
+    <Fact>
+    Public Sub AChildNodeIsAnAssemblyOfItsOwnPlacedByItsParent()
+        _app.FileOpen(WriteSample("Nested", "<functionUnitLinks>", "<nodes><node><transformations><transformation translation=""0 500 0"" /></transformations><functionUnitLinks>", "</functionUnitLinks>", "</functionUnitLinks></node></nodes>"))
+        CloseStatusWindow()
+
+        Assert.Equal({$"Component: {Imported("Nested", "Node.sldasm")}|1,0,0,0,1,0,0,0,1,1,0,0,1,0,0,0"}, File.ReadAllLines(Imported("Nested", "Node (1).sldasm")).Where(Function(l) l.StartsWith("Component: ")))
+        Assert.Equal({$"Component: {Imported("Nested", "FU1-FU1.sldasm")}|1,0,0,0,1,0,0,0,1,0,0.5,0,1,0,0,0"}, File.ReadAllLines(Imported("Nested", "Node.sldasm")).Where(Function(l) l.StartsWith("Component: ")))
+    End Sub
+
+    <Fact>
     Public Sub AMissingArticleFailsItsComponentAndTheImportGoesOn()
         _app.FileOpen(WriteSample("Missing", "40200560", "40999999"))
         Dim status = CloseStatusWindow()
@@ -250,6 +269,36 @@ Public Class AddinImportTest
         Dim options As New SettingsBackedImportOptions()
         options.ImportDirectory = _fx.ImportDirectory
         options.Save()
+    End Sub
+
+    <Fact>
+    Public Sub TheOptionsDialogOnAFirstStartShowsAndSavesTheShippedDirectories()
+        Dim settings = Evvovo.Cape.SolidWorks.Bxf20.Importer.My.MySettings.Default
+        Dim configHome = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME")
+        Dim temp = Environment.GetEnvironmentVariable("TEMP")
+        Dim firstStart = Path.Combine(_fx.Directory, "FirstStart")
+        Directory.CreateDirectory(Path.Combine(firstStart, "Bxf", "Articles"))
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(firstStart, "config"))
+        Environment.SetEnvironmentVariable("TEMP", firstStart)
+        Try
+            settings.Reload()
+            Dim shown As String = Nothing
+            Dim user = OnNextWindow(Of OptionsForm)(
+                Sub(window)
+                    shown = Control(Of Evvovo.Cape.Forms.Controls.DirectoryBrowseBox)(window, "ArticleDirBrowseBox").SelectedPath
+                    Control(Of Button)(window, "FormOKButton").PerformClick()
+                End Sub)
+            Assert.True(_app.RunMenuItem(Res.MenuShowOptions))
+            user.Wait()
+            settings.Reload()
+
+            Assert.Equal(settings.DefaultArticleDirectory, shown)
+            Assert.Equal(settings.DefaultArticleDirectory, settings.ArticleDirectory)
+        Finally
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", configHome)
+            Environment.SetEnvironmentVariable("TEMP", temp)
+            settings.Reload()
+        End Try
     End Sub
 
     <Fact>

@@ -137,6 +137,23 @@ Public Class SolidWorksJobsTest
     End Sub
 
     <Fact>
+    Public Sub TheDirectoryEnumeratorYieldsTheDocumentsOfAFolderTree()
+        Dim folder = _sw.PathOf("tree")
+        Directory.CreateDirectory(Path.Combine(folder, "sub"))
+        Dim articles = Path.Combine(Path.GetDirectoryName(ImporterFilesTest.SamplePath), "Articles")
+        File.Copy(Path.Combine(articles, "40100720.sldprt"), Path.Combine(folder, "side.sldprt"))
+        File.Copy(Path.Combine(articles, "40300000.sldasm"), Path.Combine(folder, "sub", "unit.sldasm"))
+        File.WriteAllText(Path.Combine(folder, "notes.txt"), "")
+        Dim found As New List(Of String)
+        Using documents As New SolidDirectoryEnumerator(_app, folder, True)
+            While documents.MoveNext()
+                found.Add(Path.GetFileName(documents.Current.Path))
+            End While
+        End Using
+        Assert.Equal({"side.sldprt", "unit.sldasm"}, found.OrderBy(Function(name) name))
+    End Sub
+
+    <Fact>
     Public Sub DocumentsReloadFromTheirFileAndTheApplicationRestartsAsItWas()
         Using part = _app.CreateNewDocument(swDocumentTypes_e.swDocPART, _sw.PathOf("reload.sldprt"))
             CustomPropertyManagerExtensions.SetProperty(part.Model.Extension.CustomPropertyManager(""), "Unsaved", "yes")

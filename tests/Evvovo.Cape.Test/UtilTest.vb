@@ -96,6 +96,11 @@ Public Class UtilTest
             Assert.Equal("out", starter.GetStandardOutput().Trim())
             Assert.Equal("err", starter.GetStandardError().Trim())
             Assert.Equal(3, starter.ExitCode)
+
+            starter.Reuse("-c ""echo again""")
+            Assert.True(starter.Start())
+            starter.WaitForExit()
+            Assert.Equal("again", starter.GetStandardOutput().Trim())
         End Using
     End Sub
 

@@ -127,6 +127,10 @@ Namespace Util
         ''' </summary>
         Public Sub WaitForExit()
             _process.WaitForExit()
+            ' The readers are at the end of both streams only now: the exit handler ends them here,
+            ' and Reuse can then start the process again. Raised as an event on exit, it could run
+            ' before the output was read.
+            _process_Exited(_process, EventArgs.Empty)
         End Sub
 
         ''' <summary>

@@ -20,8 +20,7 @@ Namespace My
             End Get
         End Property
 
-        <Global.System.Configuration.UserScopedSettingAttribute(),
-         Global.System.Configuration.DefaultSettingValueAttribute("")>
+        <Global.System.Configuration.UserScopedSettingAttribute()>
         Public Property ArticleDirectory() As String
             Get
                 Return CType(Me("ArticleDirectory"), String)

@@ -264,9 +264,11 @@ Namespace Schema
 
     Private Iterator Function CreateParts(ctx As ImportContext) As IEnumerable(Of ImportedComponentInstance)
       ' Child nodes come first, each wrapped in a NodeLink so the subtree is imported as a
-      ' component placed by the child's own transformations.
+      ' component placed by this node's transformations, as its links are.
       For Each child In Nodes
-        Dim childNode = ImportUtils.ImportLinked(ctx, New NodeLink(child), Nothing)
+        Dim childLink As ITransformableReferencingLink = New NodeLink(child)
+        If Transformations.Count > 0 Then childLink = New NodeChildLinkWrapper(Me, childLink)
+        Dim childNode = ImportUtils.ImportLinked(ctx, childLink, Nothing)
         Yield childNode
       Next
 
@@ -366,9 +368,9 @@ Namespace Schema
     End Property
 
     Public Function CreateTransform(ctx As ImportContext, Optional parentTransform As Global.SolidWorks.Interop.sldworks.IMathTransform = Nothing) As Global.SolidWorks.Interop.sldworks.IMathTransform Implements ITransformableLink.CreateTransform
-      ' Only the node's own transformations are joined onto the parent, since there is no inner
-      ' link to add more.
-      Return BxfMathUtils.JoinTransforms(ctx, parentTransform, _node.Transformations)
+      ' The node's own transformations are applied inside its assembly, to its links, so the
+      ' assembly itself is placed by the parent alone.
+      Return BxfMathUtils.JoinTransforms(ctx, parentTransform, Nothing)
     End Function
 
     Public Sub EnsureType(expectedType As Type) Implements IComponentInstance.EnsureType

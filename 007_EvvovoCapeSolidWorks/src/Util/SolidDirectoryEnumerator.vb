@@ -65,9 +65,9 @@ Public Class SolidDirectoryEnumerator : Implements IEnumerator(Of SolidDocument)
     ''' <param name="documentTypes">Only documents of these types will be returned.</param>
     Public Sub New(swApp As SolidApplication, directory As String, includeSubdirectories As Boolean, ParamArray documentTypes() As swDocumentTypes_e)
         Me._swApp = swApp
-        ' A pattern with a three-character extension also matches longer extensions that start
-        ' with it, so .sldprt, .sldasm and .slddrw files are returned.
-        Me._files = System.IO.Directory.GetFiles(directory, "*.sld", If(includeSubdirectories, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly))
+        ' The pattern matches .sldprt, .sldasm and .slddrw files on every platform; HandlesPath
+        ' keeps the requested types among them.
+        Me._files = System.IO.Directory.GetFiles(directory, "*.sld*", If(includeSubdirectories, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly))
 
         If documentTypes IsNot Nothing AndAlso documentTypes.Length > 0 Then
             Me._documentTypes = documentTypes

@@ -45,13 +45,15 @@ Public Class DirectoryBrowseBox
 	End Property
 
 	''' <summary>
-	''' Checks the selected path: empty or malformed, not found, or an existing directory.
+	''' Checks the selected path, with environment variables expanded as its users expand them:
+	''' empty or malformed, not found, or an existing directory.
 	''' </summary>
 	Public Function Check() As CheckResult
-		If String.IsNullOrWhiteSpace(SelectedPath) OrElse SelectedPath.IndexOfAny(Path.GetInvalidPathChars()) >= 0 Then
+		Dim expanded = Environment.ExpandEnvironmentVariables(SelectedPath)
+		If String.IsNullOrWhiteSpace(expanded) OrElse expanded.IndexOfAny(Path.GetInvalidPathChars()) >= 0 Then
 			Return CheckResult.InvalidPath
 		End If
-		Return If(Directory.Exists(SelectedPath), CheckResult.Success, CheckResult.NotFound)
+		Return If(Directory.Exists(expanded), CheckResult.Success, CheckResult.NotFound)
 	End Function
 
 	''' <summary>

@@ -1,6 +1,8 @@
 // Stand-in for the SolidWorks Document Manager (SolidWorks.Interop.swdocumentmgr), which reads and
 // writes SolidWorks files without SolidWorks: it works on the same plain-text files as the rest of
-// the stand-in. The licence key that its caller passes is not checked.
+// the stand-in. Like the Document Manager with a key it does not accept, GetApplication returns
+// null for every key, unless a test's own call has set SwDMClassFactory.LicenseAccepted to true
+// (false at start; nothing outside the tests sets it).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -98,9 +100,11 @@ namespace SolidWorks.Interop.swdocumentmgr
 
     public class SwDMClassFactory
     {
+        public static bool LicenseAccepted = false;
+
         public ISwDMApplication GetApplication(string LicenseKey)
         {
-            return new DocumentManager();
+            return LicenseAccepted ? new DocumentManager() : null;
         }
     }
 

@@ -5,6 +5,7 @@ Imports System.Runtime.InteropServices
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Components
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util.Machinings
+Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util.Machinigs
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 Imports Evvovo.Cape.Util

@@ -6,6 +6,7 @@ Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Components
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Schema
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util.Machinings
+Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util.Machinigs
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util.MachiningUtils
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst

@@ -1,4 +1,3 @@
-Imports System.Runtime.CompilerServices
 Imports System.Collections.Generic
 Imports System.Runtime.InteropServices
 Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util.Machinings
@@ -61,7 +60,6 @@ Namespace Util
         ''' <summary>
         ''' Finds the face of the specified part which has the specified location and orientation.
         ''' </summary>
-        <Extension()>
         Public Function FindFace(ByVal part As SolidPart, ByVal location As Coordinates, ByVal orientation As IMathVector, <Out> ByRef outReverseOrientation As Boolean) As IFace2
             ' False includes hidden bodies. Only solid bodies are searched.
             Dim bodies As Object() = part.Part.GetBodies2(CInt(swBodyType_e.swSolidBody), False)
@@ -134,7 +132,6 @@ Namespace Util
         ''' <param name="ctx">The context.</param>
         ''' <param name="edge">The BXF edge to find.</param>
         ''' <returns>The <see cref="Edge"/>s that match.</returns>
-        <Extension()>
         Public Function FindEdges(ByVal part As SolidPart, ByVal ctx As ImportContext, ByVal edge As BxfTargetEdge) As IEnumerable(Of Edge)
             If ctx Is Nothing Then Throw New ArgumentNullException("ctx")
             If part Is Nothing Then Throw New ArgumentNullException("part")
@@ -157,7 +154,6 @@ Namespace Util
         ''' <summary>
         ''' Creates a sketch based upon the XYZ orientation which is transformed by the specified transformation.
         ''' </summary>
-        <Extension()>
         Public Function CreateSketch(ByVal part As SolidPart, ByVal ctx As ImportContext, ByVal insertPoint As Coordinates, ByVal orientation As Coordinates, ByVal transform As IMathTransform, <Out> ByRef outFlippedOrientation As Boolean) As ISketch
 
             ' The orientation is mapped into SolidWorks space, moved by the transform, then
@@ -176,7 +172,6 @@ Namespace Util
         ''' <summary>
         ''' Calculates the bounding box of the specified part.
         ''' </summary>
-        <Extension()>
         Public Function CalculateBoundingBox(ByVal part As SolidPart) As BoundingBox
             ' Nullable, so the first body seeds the box instead of being merged with a starting
             ' value.

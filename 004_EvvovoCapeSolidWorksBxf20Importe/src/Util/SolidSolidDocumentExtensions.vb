@@ -1,4 +1,3 @@
-Imports System.Runtime.CompilerServices
 Imports System.Collections.Generic
 Imports System.Globalization
 Imports System.Linq
@@ -290,7 +289,6 @@ Namespace Util
         ''' <remarks>
         ''' If one or more edges can't be selected or an error occurs, an error will be raised.
         ''' </remarks>
-        <Extension()>
         Public Sub CreateChamfer(ByVal document As SolidSolidDocument, ByVal edges As IEnumerable(Of Edge), ByVal distance1 As Double, ByVal distance2 As Double, Optional ByVal releaseEdges As Boolean = False)
 
             If Not SelectEdges(document, edges, releaseEdges) Then
@@ -367,7 +365,6 @@ Namespace Util
             End If
         End Sub
 
-        <Extension()>
         Public Sub InsertBxfCoordinateSystem(ByVal document As SolidSolidDocument)
             Dim featureManager As FeatureManager = document.Model.FeatureManager
             Dim leftFace As Feature = document.GetPlane(StandardPlane.Right)

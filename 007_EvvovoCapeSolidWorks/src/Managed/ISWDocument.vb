@@ -53,6 +53,9 @@ Public Interface ISWDocument
     ''' <summary>
     ''' Handlers receive empty EventArgs, so any document detail must come from the sender.
     ''' </summary>
+    Event Disposing As EventHandler(Of EventArgs)
+    Event Disposed As EventHandler(Of EventArgs)
+
     ''' <summary>
     ''' Occurs when the document was modified.
     ''' </summary>
@@ -62,8 +65,5 @@ Public Interface ISWDocument
     ''' Occurs before the document is saved; a handler may redirect a SaveAs or take over the save.
     ''' </summary>
     Event Saving As EventHandler(Of Events.DocumentSavingEventArgs)
-
-    Event Disposing As EventHandler(Of EventArgs)
-    Event Disposed As EventHandler(Of EventArgs)
 End Interface
 End Namespace

@@ -1,7 +1,7 @@
 Imports System.Runtime.InteropServices
 Imports SolidWorks.Interop.sldworks
 
-Namespace Util.Machinings
+Namespace Util.Machinigs
     Friend NotInheritable Class GrooveUtils
 
         Private Sub New()

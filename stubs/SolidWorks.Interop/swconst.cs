@@ -24,54 +24,54 @@ namespace SolidWorks.Interop.swconst
     public enum swFileSaveError_e { swGenericSaveError = 1, swReadOnlySaveError = 2, swFileNameEmpty = 4 }
 
     [System.Flags]
-    public enum swFileSaveWarning_e { swFileSaveWarning_RebuildError = 1 }
+    public enum swFileSaveWarning_e { }
 
-    public enum swActivateDocError_e { swGenericActivateError = 1, swDocNeedsRebuildWarning = 2 }
+    public enum swActivateDocError_e { swGenericActivateError = 1 }
 
-    public enum swBodyType_e { swAllBodies = -1, swSolidBody = 0, swSheetBody = 1 }
+    public enum swBodyType_e { swAllBodies = -1, swSolidBody = 0 }
 
-    public enum swDestroyNotifyType_e { swDestroyNotifyDestroy = 0, swDestroyNotifyHidden = 1 }
+    public enum swDestroyNotifyType_e { swDestroyNotifyDestroy = 0 }
 
-    public enum swWindowState_e { swWindowNormal = 0, swWindowMinimized = 1, swWindowMaximized = 2 }
+    public enum swWindowState_e { swWindowMaximized = 2 }
 
-    public enum swEndConditions_e { swEndCondBlind = 0, swEndCondThroughAll = 1 }
+    public enum swEndConditions_e { swEndCondBlind = 0 }
 
     public enum swCustomInfoType_e { swCustomInfoUnknown = 0, swCustomInfoNumber = 3, swCustomInfoDouble = 5, swCustomInfoYesOrNo = 11, swCustomInfoText = 30, swCustomInfoDate = 64 }
 
     public enum swCustomPropertyAddOption_e { swCustomPropertyOnlyIfNew = 0, swCustomPropertyDeleteAndAdd = 1, swCustomPropertyReplaceValue = 2 }
 
-    public enum swCustomInfoAddResult_e { swCustomInfoAddResult_AddedOrChanged = 0, swCustomInfoAddResult_GenericFail = 1, swCustomInfoAddResult_MismatchAgainstExistingType = 2, swCustomInfoAddResult_MismatchAgainstSpecifiedType = 3 }
+    public enum swCustomInfoAddResult_e { swCustomInfoAddResult_AddedOrChanged = 0, swCustomInfoAddResult_GenericFail = 1, swCustomInfoAddResult_MismatchAgainstExistingType = 2 }
 
-    public enum swCustomInfoGetResult_e { swCustomInfoGetResult_CachedValue = 0, swCustomInfoGetResult_ResolvedValue = 1, swCustomInfoGetResult_NotPresent = 2 }
+    public enum swCustomInfoGetResult_e { swCustomInfoGetResult_ResolvedValue = 1, swCustomInfoGetResult_NotPresent = 2 }
 
     [System.Flags]
     public enum swConfigurationOptions2_e { swConfigOption_SuppressByDefault = 4, swConfigOption_DontActivate = 128 }
 
-    public enum swPersistReferencedObjectStates_e { swPersistReferencedObject_Ok = 0, swPersistReferencedObject_Deleted = 1, swPersistReferencedObject_Invalid = 3 }
+    public enum swPersistReferencedObjectStates_e { swPersistReferencedObject_Ok = 0, swPersistReferencedObject_Deleted = 1 }
 
     public enum swAppNotify_e { swAppFileNewNotify2 = 12, swAppBeginTranslationNotify = 16, swAppEndTranslationNotify = 17, swAppDocumentLoadNotify2 = 18, swAppFileOpenPreNotify = 19, swAppFileOpenPostNotify = 20, swAppFileNewPreNotify = 23 }
 
     public enum swComponentReloadError_e { swReloadOkay = 0 }
 
-    public enum swPrompForFilenameCause_e { swPromptForFilenameCause_Unknown = 0 }
+    public enum swPrompForFilenameCause_e { }
 
-    public enum swStandardViews_e { swFrontView = 1 }
+    public enum swStandardViews_e { }
 
     public enum swTableAnnotationType_e { swTableAnnotation_General = 0 }
 
-    public enum swTranslationNotifyOptions_e { swTranslationNotify_Default = 0 }
+    public enum swTranslationNotifyOptions_e { }
 
-    public enum swDwgPaperSizes_e { swDwgPaperAsize = 0 }
+    public enum swDwgPaperSizes_e { }
 
-    public enum swSurfaceCutFeatureError_e { swSurfaceCutFeatureError_NoError = 0 }
+    public enum swSurfaceCutFeatureError_e { }
 
-    public enum swUserPreferenceToggle_e { swUserPreferenceToggle_Unknown = 0 }
+    public enum swUserPreferenceToggle_e { }
 
-    public enum swUserPreferenceIntegerValue_e { swUserPreferenceIntegerValue_Unknown = 0 }
+    public enum swUserPreferenceIntegerValue_e { }
 
-    public enum swUserPreferenceDoubleValue_e { swUserPreferenceDoubleValue_Unknown = 0 }
+    public enum swUserPreferenceDoubleValue_e { }
 
-    public enum swUserPreferenceStringListValue_e { swUserPreferenceStringListValue_Unknown = 0 }
+    public enum swUserPreferenceStringListValue_e { }
 
     public enum swUserPreferenceStringValue_e { swFileLocationsDocumentTemplates = 5, swDefaultTemplatePart = 8, swDefaultTemplateAssembly = 9, swDefaultTemplateDrawing = 10 }
 
@@ -186,5 +186,5 @@ namespace SolidWorks.Interop.swconst
         swSelSUBSKETCHDEF = 154
     }
 
-    public enum swRefPlaneReferenceConstraints_e { swRefPlaneReferenceConstraint_Parallel = 1, swRefPlaneReferenceConstraint_Perpendicular = 2, swRefPlaneReferenceConstraint_Coincident = 4 }
+    public enum swRefPlaneReferenceConstraints_e { swRefPlaneReferenceConstraint_Perpendicular = 2, swRefPlaneReferenceConstraint_Coincident = 4 }
 }

@@ -122,6 +122,8 @@ namespace Evvovo.Cape.Common.Test
             Assert.False(new[] { 1, 1, 2 }.SequenceEqualAnyOrder(new[] { 1, 2 }));
             Assert.Null(Enumerable.Range(0, 3).EstimateCount());
             Assert.Equal(7, new int[0].FirstOr(7));
+            Assert.Equal(0, new[] { 0, 5 }.FirstOr(7));
+            Assert.Equal(0, new[] { 3, 0 }.FirstOr(x => x < 1, 7));
             Assert.True(new List<int>().IsEmpty());
             var set = new HashSet<int> { 1 };
             Assert.True(set.AddRange(new[] { 1, 2 }));

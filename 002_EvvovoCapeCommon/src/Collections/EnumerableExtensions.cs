@@ -226,12 +226,11 @@ namespace Evvovo.Cape.Common.Collections
     /// </summary>
     public static T FirstOr<T>( this IEnumerable<T> enumerable, T defaultValue )
     {
-      T item = enumerable.FirstOrDefault();
-      // A first element equal to default(T) also yields defaultValue. For example [0,
-      // 5].FirstOr(7) returns 7.
-      if( EqualityComparer<T>.Default.Equals( item, default( T ) ) )
-        return defaultValue;
-      return item;
+      // Any existing first element is returned, even one equal to default(T). For example [0,
+      // 5].FirstOr(7) returns 0.
+      foreach( T item in enumerable )
+        return item;
+      return defaultValue;
     }
 
     /// <summary>
@@ -240,11 +239,9 @@ namespace Evvovo.Cape.Common.Collections
     /// </summary>
     public static T FirstOr<T>( this IEnumerable<T> enumerable, Func<T, bool> predicate, T defaultValue )
     {
-      T item = enumerable.FirstOrDefault( predicate );
-      // As above, a matching element equal to default(T) is replaced by defaultValue.
-      if( EqualityComparer<T>.Default.Equals( item, default( T ) ) )
-        return defaultValue;
-      return item;
+      foreach( T item in enumerable.Where( predicate ) )
+        return item;
+      return defaultValue;
     }
   }
 }

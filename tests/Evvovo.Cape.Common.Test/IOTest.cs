@@ -95,7 +95,8 @@ namespace Evvovo.Cape.Common.Test
                 Assert.Equal(new[] { "Main", "key", "value = more" }, new[] { ini.Section, ini.Name, ini.Value });
                 Assert.True(ini.Read());
                 Assert.Equal(new[] { "Other", "x", "1" }, new[] { ini.Section, ini.Name, ini.Value });
-                Assert.Throws<IndexOutOfRangeException>(() => ini.Read());
+                Assert.True(ini.Read());
+                Assert.Equal(new[] { "Other", "broken", "" }, new[] { ini.Section, ini.Name, ini.Value });
                 Assert.False(ini.Read());
             }
         }

@@ -44,8 +44,8 @@ namespace Evvovo.Cape.Common.IO
             var chunks = line.Split(splitChars, 2);
 
             Name = chunks[0].Trim();
-            // A line without '=' has only one chunk and throws here.
-            Value = chunks[1].Trim();
+            // A line without '=' has only one chunk and gets an empty value.
+            Value = chunks.Length > 1 ? chunks[1].Trim() : string.Empty;
 
             return true;
         }

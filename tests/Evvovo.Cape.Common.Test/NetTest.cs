@@ -15,7 +15,7 @@ namespace Evvovo.Cape.Common.Test
         [Fact]
         public void QueryStringsAndContentDisposition()
         {
-            Assert.Equal("a%20b=x&y", NetUtils.ToQueryString("a b", "x&y"));
+            Assert.Equal("a%20b=x%26y", NetUtils.ToQueryString("a b", "x&y"));
             Assert.Equal("q=x%26y", NetUtils.ToQueryString("q", "x&y", false));
             Assert.Equal("a=1&b=%C3%A4", NetUtils.ToQueryString(new[] { new KeyValuePair<string, string>("a", "1"), new KeyValuePair<string, string>("b", "ä") }, false));
             Assert.Throws<ArgumentException>(() => NetUtils.ToQueryString(" ", "v"));

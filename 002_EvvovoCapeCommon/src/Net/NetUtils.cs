@@ -90,6 +90,11 @@ namespace Evvovo.Cape.Common.Net
             return segments.ToString();
         }
 
+        private static string EscapeQueryComponent(string value, bool isUri)
+        {
+            return EscapeUri(value, isUri).Replace("&", "%26").Replace("=", "%3D");
+        }
+
         private static string EscapeUriSegment(string value, bool isUri)
         {
             if (!isUri)
@@ -127,9 +132,9 @@ namespace Evvovo.Cape.Common.Net
                 throw new ArgumentNullException("value");
             }
 
-            // Name and value are escaped the same way; with isUri true, '&' and '=' are not
+            // Name and value are escaped the same way; '&' and '=' are always
             // escaped.
-            return EscapeUri(name, isUri) + "=" + EscapeUri(value, isUri);
+            return EscapeQueryComponent(name, isUri) + "=" + EscapeQueryComponent(value, isUri);
         }
 
         /// <summary>
@@ -151,7 +156,7 @@ namespace Evvovo.Cape.Common.Net
 
             // A null value throws ArgumentNullException from EscapeUri during String.Join.
             var pairs = parameters.Select(item =>
-                EscapeUri(item.Key, isUri) + "=" + EscapeUri(item.Value, isUri));
+                EscapeQueryComponent(item.Key, isUri) + "=" + EscapeQueryComponent(item.Value, isUri));
 
             // An empty sequence gives an empty string.
             return String.Join("&", pairs);

@@ -62,6 +62,7 @@ namespace Evvovo.Cape.Common.Test
         public void TypeExtensionsAndReflectionUtils()
         {
             Assert.True(typeof(List<int>).IsOfType(typeof(IEnumerable<>)));
+            Assert.True(typeof(IEnumerable<int>).IsOfType(typeof(IEnumerable<>)));
             Assert.True(typeof(SortedList<int, int>).IsOfType(typeof(SortedList<,>)));
             Assert.False(typeof(List<int>).IsOfType(typeof(Dictionary<,>)));
             Assert.True(typeof(string).IsOfType(typeof(IComparable)));

@@ -51,6 +51,10 @@ namespace Evvovo.Cape.Common.Reflection
 
         private static bool ImplementsGenericInterfaceDefinition(Type type, Type interfaceType)
         {
+            if (type.IsGenericType && type.GetGenericTypeDefinition() == interfaceType)
+            {
+                return true;
+            }
             foreach (Type definedType in type.GetInterfaces())
             {
                 if (definedType.IsGenericType

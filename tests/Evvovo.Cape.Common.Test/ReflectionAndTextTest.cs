@@ -43,6 +43,7 @@ namespace Evvovo.Cape.Common.Test
             Assert.Equal(new TypeRef(typeRef.AssemblyName.ToUpperInvariant(), typeRef.TypeName), typeRef);
             var local = new TypeRef(null, typeof(Person).FullName);
             Assert.IsType<Person>(local.CreateInstance(typeof(Person).Assembly));
+            Assert.IsType<Person>(local.CreateInstance());
             Assert.Null(new TypeRef(null, "No.Such.Type").GetReferencedType(typeof(Person).Assembly));
 
             var cache = new TypeRefInstanceCache<Person>(typeof(Person).Assembly);

@@ -1,5 +1,6 @@
 using System;
 using System.Reflection;
+using System.Runtime.CompilerServices;
 using System.Xml.Serialization;
 
 namespace Evvovo.Cape.Common.Reflection
@@ -71,9 +72,10 @@ namespace Evvovo.Cape.Common.Reflection
         /// <exception cref="MissingMethodException">
         /// No parameterless constructor is defined for this object.
         /// </exception>
+        [MethodImpl(MethodImplOptions.NoInlining)]
         public object CreateInstance(Assembly contextAssembly=null)
         {
-            return Activator.CreateInstance(GetReferencedType(contextAssembly));
+            return Activator.CreateInstance(GetReferencedType(contextAssembly ?? Assembly.GetCallingAssembly()));
         }
 
         /// <summary>
@@ -94,8 +96,8 @@ namespace Evvovo.Cape.Common.Reflection
             }
             else
             {
-                // Assembly.GetCallingAssembly sees this method's caller, which is this class when
-                // reached through CreateInstance.
+                // Assembly.GetCallingAssembly sees this method's caller; CreateInstance passes
+                // its own caller's assembly instead.
                 assembly = Assembly.GetCallingAssembly();
             }
             // Returns null for an unknown type; CreateInstance then passes null to Activator,

@@ -239,9 +239,7 @@ namespace Evvovo.Cape.Common.Collections
     /// </summary>
     public static T FirstOr<T>( this IEnumerable<T> enumerable, Func<T, bool> predicate, T defaultValue )
     {
-      foreach( T item in enumerable.Where( predicate ) )
-        return item;
-      return defaultValue;
+      return enumerable.Where( predicate ).FirstOr( defaultValue );
     }
   }
 }

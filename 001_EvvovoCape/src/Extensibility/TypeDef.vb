@@ -51,7 +51,6 @@ Namespace Extensibility
 		Public Property Codebase As String
 
 		<XmlAttribute()>
-		<XmlText()>
 		Public Property Name As String
 
 

@@ -75,6 +75,9 @@ Public Class UtilTest
         Assert.Equal("/c", read.Paths.Entries(0))
         Dim typeDef As TypeDef = CType(read.Xml.Deserialize(GetType(TypeDef)), TypeDef)
         Assert.Same(GetType(UtilTest), typeDef.GetReflectedType(Nothing))
+        Dim list As New XmlString()
+        list.Serialize(New List(Of String) From {"a"})
+        Assert.Equal({"a"}, CType(list.Deserialize(GetType(List(Of String))), List(Of String)))
 
         Dim patterns As New WildcardStringCollection() From {"*.bxf", "a?c"}
         Assert.True(patterns.ContainsLike("x.bxf"))

@@ -128,9 +128,9 @@ Namespace Extensibility
 
 		Private Shared Function FlexibleDeserialize(ByVal serializedType As System.Type, ByVal data As XmlReader, ByVal knownTypes As Type()) As Object
 
-			' Types marked with DataContract or CollectionDataContract are read with
-			' DataContractSerializer, and all other types are read with XmlSerializer.
-			If Attribute.IsDefined(serializedType, GetType(DataContractAttribute)) OrElse Attribute.IsDefined(serializedType, GetType(CollectionDataContractAttribute)) Then
+			' Types marked with XmlType are read with XmlSerializer, and all other types are read
+			' with DataContractSerializer.
+			If Not Attribute.IsDefined(serializedType, GetType(XmlTypeAttribute)) Then
 				Return New DataContractSerializer(serializedType, knownTypes).ReadObject(data)
 			Else
 				Dim serializer As New XmlSerializer(serializedType, knownTypes)

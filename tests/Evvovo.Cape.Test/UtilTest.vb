@@ -14,10 +14,11 @@ Public Class UtilTest
         Using writer As New Evvovo.Cape.IO.CsvWriter(stream)
             writer.Write("x")
             writer.Write("a""b")
+            writer.WriteValue(5)
             writer.WriteLine()
         End Using
         Dim text As String = System.Text.Encoding.UTF8.GetString(stream.ToArray()).TrimStart(ChrW(&HFEFF))
-        Assert.Equal("""x"";""a""""b"";" & Environment.NewLine, text)
+        Assert.Equal("""x"";""a""""b"";5" & Environment.NewLine, text)
     End Sub
 
     <Fact>

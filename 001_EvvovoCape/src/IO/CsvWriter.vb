@@ -162,7 +162,7 @@ Public Class CsvWriter
     ''' </summary>
     Public Overloads Sub WriteValue(ByVal value As Boolean)
 
-        MyBase.Write(value)
+        MyBase.Write(value.ToString())
     End Sub
 
 
@@ -206,9 +206,9 @@ Public Class CsvWriter
             If (index < 0) Then
                 Throw New ArgumentOutOfRangeException("index")
             End If
-            ' A count of zero is rejected here, so an empty slice cannot be written through this
-            ' overload.
-            If (count <= 0) Then
+            ' A negative count is rejected here, while a count of zero writes an empty slice
+            ' through this overload.
+            If (count < 0) Then
                 Throw New ArgumentOutOfRangeException("count")
             End If
             ' The slice must fit inside the buffer. Example: with Length 5 and index 3, count may
@@ -232,7 +232,7 @@ Public Class CsvWriter
     ''' </summary>
     Public Overloads Sub WriteValue(ByVal value As Decimal)
 
-        MyBase.Write(value)
+        MyBase.Write(value.ToString(FormatProvider))
     End Sub
 
 
@@ -240,35 +240,35 @@ Public Class CsvWriter
     '''   Write a value to the strem, without prenending the double qoute and the semicolon.
     ''' </summary>
     Public Overloads Sub WriteValue(ByVal value As Double)
-        MyBase.Write(value)
+        MyBase.Write(value.ToString(FormatProvider))
     End Sub
 
     ''' <summary>
     '''   Write a value to the strem, without prenending the double qoute and the semicolon.
     ''' </summary>
     Public Overloads Sub WriteValue(ByVal value As Integer)
-        MyBase.Write(value)
+        MyBase.Write(value.ToString(FormatProvider))
     End Sub
 
     ''' <summary>
     '''   Write a value to the strem, without prenending the double qoute and the semicolon.
     ''' </summary>
     Public Overloads Sub WriteValue(ByVal value As Long)
-        MyBase.Write(value)
+        MyBase.Write(value.ToString(FormatProvider))
     End Sub
 
     ''' <summary>
     '''   Write a value to the strem, without prenending the double qoute and the semicolon.
     ''' </summary>
     Public Overloads Sub WriteValue(ByVal value As Object)
-        MyBase.Write(value)
+        MyBase.Write(String.Format(FormatProvider, "{0}", value))
     End Sub
 
     ''' <summary>
     '''   Write a value to the strem, without prenending the double qoute and the semicolon.
     ''' </summary>
     Public Overloads Sub WriteValue(ByVal value As Single)
-        MyBase.Write(value)
+        MyBase.Write(value.ToString(FormatProvider))
     End Sub
 
     ''' <summary>
@@ -276,7 +276,7 @@ Public Class CsvWriter
     ''' </summary>
     <CLSCompliant(False)>
     Public Overloads Sub WriteValue(ByVal value As UInteger)
-        MyBase.Write(value)
+        MyBase.Write(value.ToString(FormatProvider))
     End Sub
 
     ''' <summary>
@@ -284,7 +284,7 @@ Public Class CsvWriter
     ''' </summary>
     <CLSCompliant(False)>
     Public Overloads Sub WriteValue(ByVal value As ULong)
-        MyBase.Write(value)
+        MyBase.Write(value.ToString(FormatProvider))
     End Sub
 
     ''' <summary>
@@ -307,7 +307,7 @@ Public Class CsvWriter
     ''' <param name = "format">A format string (<see cref = "String.Format" />.</param>
     ''' <param name = "arg0">An argument to write to the text stream.</param>
     Public Overloads Sub WriteValue(ByVal format As String, ByVal arg0 As Object)
-        MyBase.Write(format, arg0)
+        MyBase.Write(String.Format(FormatProvider, format, arg0))
     End Sub
 
     ''' <summary>
@@ -318,7 +318,7 @@ Public Class CsvWriter
     ''' <param name = "arg0">The first argument to write to the text stream.</param>
     ''' <param name = "arg1">The second argument to write to the output stream.</param>
     Public Overloads Sub WriteValue(ByVal format As String, ByVal arg0 As Object, ByVal arg1 As Object)
-        MyBase.Write(format, arg0, arg1)
+        MyBase.Write(String.Format(FormatProvider, format, arg0, arg1))
     End Sub
 
     ''' <summary>
@@ -331,7 +331,7 @@ Public Class CsvWriter
     ''' <param name = "arg2">The third argument to write to the text stream.</param>
     Public Overloads Sub WriteValue(ByVal format As String, ByVal arg0 As Object, ByVal arg1 As Object, ByVal arg2 As _
         Object)
-        MyBase.Write(format, arg0, arg1, arg2)
+        MyBase.Write(String.Format(FormatProvider, format, arg0, arg1, arg2))
     End Sub
 
     ''' <summary>
@@ -341,7 +341,7 @@ Public Class CsvWriter
     ''' <param name = "format">A format string (<see cref = "String.Format" />.</param>
     ''' <param name = "arg">An argument to write to the text stream.</param>
     Public Overloads Sub WriteValue(ByVal format As String, ByVal ParamArray arg As Object())
-        MyBase.Write(format, arg)
+        MyBase.Write(String.Format(FormatProvider, format, arg))
     End Sub
 
     ''' <summary>

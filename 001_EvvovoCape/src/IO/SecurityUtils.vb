@@ -80,10 +80,11 @@ Public NotInheritable Class SecurityUtils
 
         ' Rules are matched against this identity's user and group memberships, including an
         ' impersonated identity if the thread has one.
-        Dim currentUserIdentity As WindowsIdentity = WindowsIdentity.GetCurrent()
+        Using currentUserIdentity As WindowsIdentity = WindowsIdentity.GetCurrent()
         Dim currentUserPrincipal As New WindowsPrincipal(currentUserIdentity)
 
         Dim rights As FileSystemRights
+        Dim deniedRights As FileSystemRights
 
 
         ' Both explicit and inherited rules are read, with identities translated to NTAccount so
@@ -104,11 +105,11 @@ Public NotInheritable Class SecurityUtils
             Dim fileSystemAccessRights As FileSystemRights = fsAccessRule.FileSystemRights
 
             ' just convert values and sum them up
-            If fileSystemAccessRights < 0 Then fileSystemAccessRights = MapGenericRightsToFileSystemRights(fileSystemAccessRights)
+            If (fileSystemAccessRights And CType(&HF0000000, FileSystemRights)) <> 0 Then fileSystemAccessRights = MapGenericRightsToFileSystemRights(fileSystemAccessRights)
             If fsAccessRule.AccessControlType = AccessControlType.Allow Then
-                rights = rights Or fileSystemAccessRights
+                rights = rights Or (fileSystemAccessRights And Not deniedRights)
             Else
-                rights = rights Xor fileSystemAccessRights
+                deniedRights = deniedRights Or fileSystemAccessRights
             End If
 
             ' Stops scanning once every right in maxCheckedPermissions is set. Example: asking
@@ -118,6 +119,7 @@ Public NotInheritable Class SecurityUtils
 
 
         Return rights
+        End Using
     End Function
 
 

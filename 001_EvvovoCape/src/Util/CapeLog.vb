@@ -31,7 +31,7 @@ Public NotInheritable Class CapeLog
     ''' GetLogger goes through LogRepository, so initializing this field configures logging when the
     ''' class is first used. _rootLog is still Nothing at that point.
     ''' </summary>
-    Private Shared ReadOnly _log As ILog = GetLogger(GetType(CapeLog))
+    Private Shared _log As ILog = GetLogger(GetType(CapeLog))
 
     Public Shared Function LogApplicationStarted(ByVal application As String) As Boolean
         Try
@@ -213,6 +213,8 @@ Public NotInheritable Class CapeLog
         ' one just runs configuration again.
         If _logRepository IsNot Nothing AndAlso _logRepository IsNot repository Then
             _logRepository.Shutdown()
+            If _rootLog IsNot Nothing Then _rootLog = LogManager.GetLogger(repository.Name, _rootLogName)
+            If _log IsNot Nothing Then _log = LogManager.GetLogger(repository.Name, GetType(CapeLog))
         End If
         ConfigureLoggerRepository(repository)
     End Sub
@@ -265,7 +267,11 @@ Public NotInheritable Class CapeLog
             ' Only the first repository registered gets the "CAPE" alias. It keeps the alias after
             ' a later ForceLoggerRepository.
             If Not s.ExistsRepository(RepositoryAlias) Then
-                s.AliasRepository(RepositoryAlias, repository)
+                Try
+                    s.AliasRepository(RepositoryAlias, repository)
+                Catch ex As InvalidOperationException
+                    ' The alias already points to an earlier repository, which keeps it.
+                End Try
             End If
         End If
     End Sub

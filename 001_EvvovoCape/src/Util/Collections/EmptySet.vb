@@ -78,7 +78,9 @@ Public NotInheritable Class EmptySet(Of T)
     End Sub
 
     Public Function IsProperSubsetOf(ByVal other As IEnumerable(Of T)) As Boolean Implements ISet(Of T).IsProperSubsetOf
-        Return True
+        Using enumerator As IEnumerator(Of T) = other.GetEnumerator()
+            Return enumerator.MoveNext()
+        End Using
     End Function
 
     Public Function IsProperSupersetOf(ByVal other As IEnumerable(Of T)) As Boolean Implements ISet(Of T).IsProperSupersetOf
@@ -91,11 +93,13 @@ Public NotInheritable Class EmptySet(Of T)
     End Function
 
     Public Function IsSupersetOf(ByVal other As IEnumerable(Of T)) As Boolean Implements ISet(Of T).IsSupersetOf
-        Return False
+        Using enumerator As IEnumerator(Of T) = other.GetEnumerator()
+            Return Not enumerator.MoveNext()
+        End Using
     End Function
 
     Public Function Overlaps(ByVal other As IEnumerable(Of T)) As Boolean Implements ISet(Of T).Overlaps
-        Return True
+        Return False
     End Function
 
     Public Function SetEquals(ByVal other As IEnumerable(Of T)) As Boolean Implements ISet(Of T).SetEquals

@@ -134,7 +134,7 @@ Namespace Util
 
             ' An index past the end appends instead of throwing. A negative index still throws
             ' ArgumentOutOfRangeException.
-            If (_entries.Count = 0 OrElse index <= _entries.Count) Then
+            If (index <= _entries.Count) Then
                 _entries.Insert(index, item)
             Else
                 _entries.Add(item)

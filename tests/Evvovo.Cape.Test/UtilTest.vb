@@ -94,10 +94,10 @@ Public Class UtilTest
 
     <Fact>
     Public Sub ProcessOutputIsCaptured()
-        Using starter As New ProcessStarter("/bin/sh", "-c ""echo out; echo err 1>&2; exit 3""")
+        Using starter As New ProcessStarter("/bin/sh", "-c ""echo out; echo more; echo err 1>&2; exit 3""")
             Assert.True(starter.Start())
             starter.WaitForExit()
-            Assert.Equal("out", starter.GetStandardOutput().Trim())
+            Assert.Equal("out" & Environment.NewLine & "more", starter.GetStandardOutput().Trim())
             Assert.Equal("err", starter.GetStandardError().Trim())
             Assert.Equal(3, starter.ExitCode)
 

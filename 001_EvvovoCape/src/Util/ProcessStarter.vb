@@ -154,15 +154,15 @@ Namespace Util
         End Sub
 
         ''' <summary>
-        ''' This handler runs on a thread-pool thread. Lines are written without a line separator,
-        ''' so captured lines run together. The final call carries Nothing, which writes nothing.
+        ''' This handler runs on a thread-pool thread. Each line is written with a line separator.
+        ''' The final call carries Nothing, which writes nothing.
         ''' </summary>
         Private Sub _process_ErrorDataReceived(ByVal sender As Object, ByVal e As DataReceivedEventArgs) Handles _process.ErrorDataReceived
-            _errorWriter.Write(e.Data)
+            If e.Data IsNot Nothing Then _errorWriter.WriteLine(e.Data)
         End Sub
 
         Private Sub _process_OutputDataReceived(ByVal sender As Object, ByVal e As DataReceivedEventArgs) Handles _process.OutputDataReceived
-            _outputWriter.Write(e.Data)
+            If e.Data IsNot Nothing Then _outputWriter.WriteLine(e.Data)
         End Sub
 
         Private Sub _process_Exited(ByVal sender As Object, ByVal e As EventArgs) Handles _process.Exited

@@ -87,13 +87,15 @@ Friend NotInheritable Class ImportUtils
         If machinings Is Nothing Then Throw New ArgumentNullException(NameOf(machinings))
         Using groupBuilder As MachiningGroupBuilder = New MachiningGroupBuilder()
             For Each machining In machinings
+                Dim transform As IMathTransform = Nothing
                 Try
-                    Dim transform = DirectCast(machining, ITransformableLink).CreateTransform(ctx, parentTransform)
+                    transform = DirectCast(machining, ITransformableLink).CreateTransform(ctx, parentTransform)
                     Dim machiningInstance = machining.GetMachiningInstance(ctx)
                     Dim concrete = TryCast(machining, MachiningLink)
                     machiningInstance.AddToCollector(ctx, groupBuilder, Nothing, transform)
                 Catch ex As Exception
                     AddMessage(ctx.BxfContext, MessageLevel.[Error], $"Failed to add machining {machining.ReferenceId}.", ex)
+                    If transform IsNot Nothing Then Marshal.ReleaseComObject(transform)
                 End Try
             Next machining
             If ctx.IsCanceled Then Return

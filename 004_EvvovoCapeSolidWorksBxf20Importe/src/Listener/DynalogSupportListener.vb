@@ -32,7 +32,7 @@ Namespace Listener
                     If regKey Is Nothing Then
                         Return Nothing
                     Else
-                        Dim versionValue As String = regKey.GetValue("Version").ToString()
+                        Dim versionValue As String = regKey.GetValue("Version")?.ToString()
                         Return versionValue
                     End If
                 End Using

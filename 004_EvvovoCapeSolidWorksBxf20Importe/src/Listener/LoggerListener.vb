@@ -28,7 +28,7 @@ Namespace Listener
         End Sub
 
         Public Overrides Sub OnEndImport(ctx As ImportContext, imported As IDescribable, success As Boolean, cause As Exception)
-            If _log.IsDebugEnabled Then _log.DebugFormat($"Finished import of '{imported.DisplayId}' (#{imported.DisplayName}). Success = {success}", cause)
+            If _log.IsDebugEnabled Then _log.Debug($"Finished import of '{imported.DisplayId}' (#{imported.DisplayName}). Success = {success}", cause)
         End Sub
 
         Public Overrides Sub OnLog(level As MessageLevel, message As String, cause As Exception)

@@ -380,6 +380,7 @@ Public Class Drilling
 				Marshal.ReleaseComObject(constructionPoint)
 			End If
 
+			Marshal.ReleaseComObject(manager)
 			Throw New SolidWorksException(My.Resources.FailedToDrawCircle)
 		End If
 		Marshal.ReleaseComObject(circle)
@@ -404,10 +405,10 @@ Public Class Drilling
 		Try
 
 			DrawToSketch(ctx, part, cutSketch, insertPoint)
-			Marshal.ReleaseComObject(cutSketch)
 
 		Finally
 
+			Marshal.ReleaseComObject(cutSketch)
 			part.ToggleSketchUpdate(True)
 
 		End Try

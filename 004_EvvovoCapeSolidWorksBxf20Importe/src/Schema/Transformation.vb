@@ -91,6 +91,7 @@ Namespace Schema
 
     Public Overloads Shared Function Equals(transformA As Transformation, transformB As Transformation) As Boolean
       If transformA Is Nothing Then Return transformB Is Nothing
+      If transformB Is Nothing Then Return False
       Return transformA.Equals(transformB)
     End Function
 
@@ -99,6 +100,7 @@ Namespace Schema
     ''' </summary>
     Public Overloads Shared Function Equals(transformsA As IList(Of Transformation), transformsB As IList(Of Transformation)) As Boolean
       If transformsA Is Nothing Then Return transformsB Is Nothing
+      If transformsB Is Nothing Then Return False
       If transformsA.Count <> transformsB.Count Then Return False
       Return transformsA.SequenceEqual(transformsB)
     End Function

@@ -93,17 +93,19 @@ Namespace Util.Articles
 
         Private Shared Function GetFile(fileNames As IEnumerable(Of String), preferPart As Boolean) As String
             Dim preferExt = If(preferPart, ".sldprt", ".sldasm")
+            Dim otherExt = If(preferPart, ".sldasm", ".sldprt")
             Dim lastFile As String = Nothing
 
-            ' Returns the first file with the preferred extension, otherwise the last listed file.
-            ' Returns Nothing only for an empty list, which AddToCache never creates.
+            ' Returns the first file with the preferred extension, otherwise the last listed file
+            ' with the other model extension. Returns Nothing when there is neither, e.g. for a
+            ' drawing alone.
             For Each fileName In fileNames
-                ' The comparison is case-sensitive, so "A.SLDPRT" does not count as a preferred
-                ' part and only wins if it is the last entry.
-                If Path.GetExtension(fileName).Equals(preferExt) Then
+                ' The comparison ignores case, so "A.SLDPRT" counts as a preferred part as
+                ' well.
+                If Path.GetExtension(fileName).Equals(preferExt, StringComparison.OrdinalIgnoreCase) Then
                     Return fileName
                 End If
-                lastFile = fileName
+                If Path.GetExtension(fileName).Equals(otherExt, StringComparison.OrdinalIgnoreCase) Then lastFile = fileName
             Next
 
             Return lastFile

@@ -326,6 +326,13 @@ Public Class AddinImportTest
         Assert.Contains(recorder.Logged, Function(m) m.Item2.Contains("'colour'"))
         Assert.Contains(memory.GetEvents(), Function(e) e.RenderedMessage.Contains("'colour'"))
         Assert.Equal(2, File.ReadAllLines(Imported("Caller", "FU1-FU1.sldasm")).Count(Function(l) l.StartsWith("Component: ")))
+
+        Dim pick = Directory.CreateDirectory(Path.Combine(_fx.Directory, "Pick")).FullName
+        For Each name In {"A.sldprt", "A.sldasm", "B.slddrw"}
+            File.WriteAllText(Path.Combine(pick, name), "")
+        Next
+        Dim locator As New CachedArticleLocatorDecorator(New DirectoryArticleLocator(pick, False))
+        Assert.Equal({"A.sldprt", "A.sldasm"}, {True, False}.Select(Function(preferPart) Path.GetFileName(locator.Find(Nothing, "A", preferPart))))
     End Sub
 
     Private Shared Iterator Function AllControls(parent As Control) As IEnumerable(Of Control)

@@ -22,7 +22,9 @@ Public Class CachedArticleLocatorDecorator
 
 		' Only found paths are cached, so a missing article queries the inner locator on every
 		' call.
-		If Not String.IsNullOrEmpty(componentNo) AndAlso _cache.TryGetValue(componentNo, result) Then
+		Dim key As String = componentNo & vbNullChar & If(preferPart, "1", "0")
+
+		If Not String.IsNullOrEmpty(componentNo) AndAlso _cache.TryGetValue(key, result) Then
 			Return result
 		End If
 
@@ -30,8 +32,8 @@ Public Class CachedArticleLocatorDecorator
 		result = _innerLocator.Find(ctx, componentNo, preferPart)
 
 		If (result IsNot Nothing) AndAlso Not String.IsNullOrEmpty(componentNo) Then
-			' The key ignores preferPart: the first result is returned for both preferences.
-			_cache(componentNo) = result
+			' The key includes preferPart, so each preference keeps its own result.
+			_cache(key) = result
 		End If
 
 		Return result
@@ -40,14 +42,15 @@ Public Class CachedArticleLocatorDecorator
 	<Obsolete("Use overload without articleName instead.")>
 	Public Function Find(ctx As ImportContext, componentNo As String, articleName As String, preferPart As Boolean) As String Implements IArticleLocator.Find
 		Dim result As String = Nothing
+		Dim preference As String = vbNullChar & If(preferPart, "1", "0")
 
-		If Not String.IsNullOrEmpty(componentNo) AndAlso _cache.TryGetValue(componentNo, result) Then
+		If Not String.IsNullOrEmpty(componentNo) AndAlso _cache.TryGetValue(componentNo & preference, result) Then
 			Return result
 		End If
 
 		' Article names share the dictionary with component numbers, so one can hit the other's
 		' entry.
-		If Not String.IsNullOrEmpty(articleName) AndAlso _cache.TryGetValue(articleName, result) Then
+		If Not String.IsNullOrEmpty(articleName) AndAlso _cache.TryGetValue(articleName & preference, result) Then
 			Return result
 		End If
 
@@ -56,11 +59,11 @@ Public Class CachedArticleLocatorDecorator
 		' Stored under both keys so either lookup hits next time.
 		If result IsNot Nothing Then
 			If Not String.IsNullOrEmpty(componentNo) Then
-				_cache(componentNo) = result
+				_cache(componentNo & preference) = result
 			End If
 
 			If Not String.IsNullOrEmpty(articleName) Then
-				_cache(articleName) = result
+				_cache(articleName & preference) = result
 			End If
 		End If
 

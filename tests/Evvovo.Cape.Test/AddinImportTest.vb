@@ -333,6 +333,7 @@ Public Class AddinImportTest
         Next
         Dim locator As New CachedArticleLocatorDecorator(New DirectoryArticleLocator(pick, False))
         Assert.Equal({"A.sldprt", "A.sldasm"}, {True, False}.Select(Function(preferPart) Path.GetFileName(locator.Find(Nothing, "A", preferPart))))
+        Assert.Null(locator.Find(Nothing, "B", True))
     End Sub
 
     Private Shared Iterator Function AllControls(parent As Control) As IEnumerable(Of Control)

@@ -78,10 +78,13 @@ Public Class DirectoryArticleLocator
 			End If
 
 			' No match in preferred format. Go for assembly then.
-			assemblyMatch = file
+			Dim extension As String = Path.GetExtension(file)
+			If ".sldasm".Equals(extension, StringComparison.OrdinalIgnoreCase) OrElse ".sldprt".Equals(extension, StringComparison.OrdinalIgnoreCase) Then
+				assemblyMatch = file
+			End If
 		Next
 
-		' Without a preferred match, this is the last other file found, whatever its extension;
+		' Without a preferred match, this is the last other part or assembly file found;
 		' Nothing if none.
 		Return assemblyMatch
 	End Function

@@ -416,7 +416,7 @@ Namespace Util
             Dim result As New Tuple(Of Coordinates, Coordinates)(Coordinates.Create(point1), Coordinates.Create(point2))
 
             Runtime.InteropServices.Marshal.ReleaseComObject(startPoint)
-            Runtime.InteropServices.Marshal.ReleaseComObject(point1)
+            If (point1 IsNot startPoint) Then Runtime.InteropServices.Marshal.ReleaseComObject(point1)
             Runtime.InteropServices.Marshal.ReleaseComObject(point2)
 
             Return result

@@ -70,9 +70,12 @@ Public Structure Coordinates
         If match.Success Then
             ' Group 1 fails only when the input held no numbers at all.
             If match.Groups(1).Success Then
-                Dim x = Double.Parse(match.Groups(2).Value, CultureInfo.InvariantCulture)
-                Dim y = Double.Parse(match.Groups(3).Value, CultureInfo.InvariantCulture)
-                Dim z = Double.Parse(match.Groups(4).Value, CultureInfo.InvariantCulture)
+                Dim x, y, z As Double
+                If Not (Double.TryParse(match.Groups(2).Value, NumberStyles.Float, CultureInfo.InvariantCulture, x) AndAlso
+                        Double.TryParse(match.Groups(3).Value, NumberStyles.Float, CultureInfo.InvariantCulture, y) AndAlso
+                        Double.TryParse(match.Groups(4).Value, NumberStyles.Float, CultureInfo.InvariantCulture, z)) Then
+                    Throw New InvalidOperationException(String.Format(CultureInfo.CurrentUICulture, "Invalid vector value '{0}'.", value))
+                End If
                 Return New Coordinates(x, y, z)
             End If
             Return Zero

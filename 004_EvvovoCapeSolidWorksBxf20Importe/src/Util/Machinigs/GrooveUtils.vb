@@ -28,6 +28,7 @@ Namespace Util.Machinigs
             Dim widthDepthCorner = CType(widthCorner.AddVector(depthRawVec), IMathPoint)
             Marshal.ReleaseComObject(widthCorner)
             Marshal.ReleaseComObject(depthRawVec)
+            Marshal.ReleaseComObject(depthVec)
             Marshal.ReleaseComObject(widthVec)
             Marshal.ReleaseComObject(widthNorm)
             Marshal.ReleaseComObject(sketchNormal)

@@ -24,6 +24,7 @@ Namespace Util
             If orientation Is Nothing Then Throw New ArgumentNullException("orientation")
 
             Dim sketchManager As ISketchManager = part.Model.SketchManager
+            Try
             Dim activeSketch As Sketch = sketchManager.ActiveSketch
             ' Refuses to continue while a sketch is open. The selection and InsertSketch(True)
             ' below are meant to start a fresh sketch.
@@ -52,9 +53,11 @@ Namespace Util
             sketchManager.InsertSketch(True)
             activeSketch = sketchManager.ActiveSketch
             If activeSketch Is Nothing Then Throw New SolidWorksException("Failed to create new sketch.")
-            Marshal.ReleaseComObject(sketchManager)
             ' The caller owns the returned sketch and must release it.
             Return activeSketch
+            Finally
+                Marshal.ReleaseComObject(sketchManager)
+            End Try
         End Function
 
         ''' <summary>
@@ -69,7 +72,6 @@ Namespace Util
             ' Copy orientation and reverse 
             Dim negatedVector As MathVector = orientation.Scale(-1)
             Dim negArraydata As Double() = negatedVector.ArrayData
-            Marshal.ReleaseComObject(negatedVector)
 
             Try
                 If bodies IsNot Nothing Then

@@ -1,4 +1,7 @@
 Imports System.IO
+Imports Evvovo.Cape.SolidWorks
+Imports Evvovo.Cape.SolidWorks.Bxf20.Importer.Util
+Imports SolidWorks.Interop.sldworks
 Imports Res = Evvovo.Cape.SolidWorks.Bxf20.Importer.My.Resources.Resources
 
 ''' <summary>
@@ -81,6 +84,15 @@ Public Class MachiningImportTest
         Assert.Contains("Chamfer1|Chamfer|distance1=0.002;distance2=0.002;edges=0,0,0>0.56,0,0", features)
         Assert.Equal({"Fillet1|Fillet|radius=0.003;edges=0,0.72,0>0,0,0"}, features.Where(Function(f) f.Contains("|Fillet|")))
         Assert.Contains(String.Format(Res.FailedToApplyMachiningTo, Res.BxfTypeRounding, "ROUNDING", "40100720CHAMFERCHAMFER.sldprt"), _fx.Status)
+
+        Using swApp As New SolidApplication(_fx.Addin.Application, False),
+              part = CType(swApp.OpenDocument(Path.Combine(_fx.Addin.ArticleDirectory, "40100720.sldprt"), False), SolidPart)
+            Dim edges = CType(CType(CType(part.Part.GetBodies2(0, False), Object())(0), Body2).GetEdges(), Object()).Take(2).Cast(Of Edge)()
+            part.CreateChamfer(edges, 0.001)
+            part.Save(Path.Combine(_fx.Addin.Directory, "chamfered.sldprt"), True)
+            swApp.CloseDocument(part.Model)
+        End Using
+        Assert.Contains(File.ReadAllLines(Path.Combine(_fx.Addin.Directory, "chamfered.sldprt")), Function(l) l.StartsWith("Feature: Chamfer1|") AndAlso l.Split("/"c).Length = 2)
     End Sub
 
     <Fact>

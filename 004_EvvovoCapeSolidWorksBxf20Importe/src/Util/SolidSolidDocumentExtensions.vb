@@ -62,8 +62,8 @@ Namespace Util
         ''' <exception cref="SolidWorksException">If the plane could not be created.</exception>
         <Extension()>
         Public Function GetOrCreatePlane(ByVal document As SolidSolidDocument, ByVal ctx As SwxContext, ByVal orientation As IMathVector, ByVal location As Coordinates, <Out> ByRef flipPlane As Boolean) As IFeature
-            ' One point object serves every plane test and the plane creation. It is released only
-            ' on the creation path.
+            ' One point object serves every plane test and the plane creation. It is released on
+            ' both the match and the creation paths.
             Dim pointObject As MathPoint = ctx.Math.CreatePoint(location.ToArray)
 
             Using enumerator As New FilteredFeatureEnumerator(document, "RefPlane")
@@ -85,6 +85,7 @@ Namespace Util
                                     enumerator.SpareCurrent()
                                     ' The matched feature goes to the caller unreleased.
                                     ' CreateSketchFor releases it after selecting it.
+                                    Marshal.ReleaseComObject(pointObject)
                                     Return enumerator.Current
                                 End If
                             End If
@@ -226,7 +227,7 @@ Namespace Util
             Dim edgeSelected As Boolean = False
 
             For Each edge As IEdge In edges
-                If Not DirectCast(edge, IEntity).Select4(False, Nothing) Then
+                If Not DirectCast(edge, IEntity).Select4(edgeSelected, Nothing) Then
                     Throw New SolidWorksException("Failed to select edge for fillet.")
                 End If
                 edgeSelected = True

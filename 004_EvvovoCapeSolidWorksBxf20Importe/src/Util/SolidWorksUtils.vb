@@ -118,6 +118,9 @@ Namespace Util
             Dim normalStart As SW.MathVector = expectedStartVector.Normalise()
             Dim normalEnd As SW.MathVector = expectedEndVector.Normalise()
 
+            Marshal.ReleaseComObject(expectedStartVector)
+            Marshal.ReleaseComObject(expectedEndVector)
+
             ' A zero-length vector means the points coincide, which counts as a match.
             Dim result As Boolean = VectorEqualsOrZeroLength(normalStart, expectedEdgeNormal) OrElse _
                 VectorEqualsOrZeroLength(normalEnd, expectedEdgeNormal)

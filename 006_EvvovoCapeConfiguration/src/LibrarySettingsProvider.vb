@@ -95,10 +95,10 @@ Public Class LibrarySettingsProvider
                 End If
 
                 ' First look in the user settings
-                If userSettingsGroup IsNot Nothing Then
+                If userSettingsSection IsNot Nothing Then
                     setting = userSettingsSection.Settings.Get(prop.Name)
                 End If
-            ElseIf appSettingsGroup IsNot Nothing Then
+            ElseIf appSettingsSection IsNot Nothing Then
                 setting = appSettingsSection.Settings.Get(prop.Name)
             End If
 
@@ -134,7 +134,13 @@ Public Class LibrarySettingsProvider
                 Else
 
                     ' If the value is still the default value, skip saving it to the new config.
-                    SetValue(value.Property, userSettingsSection.Settings.[Get](value.Name), value)
+                    Dim oldSetting As SettingElement = Nothing
+                    If userSettingsSection IsNot Nothing Then
+                        oldSetting = userSettingsSection.Settings.[Get](value.Name)
+                    End If
+                    If oldSetting IsNot Nothing Then
+                        SetValue(value.Property, oldSetting, value)
+                    End If
                     ' After SetValue the value must not count as changed, or SetPropertyValues
                     ' would write it out.
                     value.IsDirty = False
@@ -253,7 +259,11 @@ Public Class LibrarySettingsProvider
 
             ' Use the ValueXml to deserialize the value.
             Dim xs As New XmlSerializer(setting.PropertyType)
-            Using nr As New XmlNodeReader(GetFirstChildElement(settingElement.Value.ValueXml))
+            Dim firstChild As XmlNode = GetFirstChildElement(settingElement.Value.ValueXml)
+            If firstChild Is Nothing Then
+                Return
+            End If
+            Using nr As New XmlNodeReader(firstChild)
                 value.PropertyValue = xs.Deserialize(nr)
                 value.IsDirty = False
             End Using

@@ -249,7 +249,7 @@ Public MustInherit Class RegistrySettingsProvider
                 Else
 
                     ' The value is not stored in the Registry
-                    itemValue.PropertyValue = setting.DefaultValue
+                    itemValue.SerializedValue = setting.DefaultValue
                 End If
 
                 ' init
@@ -320,6 +320,7 @@ Public MustInherit Class RegistrySettingsProvider
         'to keep it for ApplicationScopeSettings
         Dim regKeyLocalMachine As RegistryKey = Nothing
 
+        Try
         ' Iterate throw the collection passed in by the caller
         For Each value As SettingsPropertyValue In collection
 
@@ -383,6 +384,7 @@ Public MustInherit Class RegistrySettingsProvider
 
         Next
 
+        Finally
         ' Close the open keys
         If regKeyCurrentUser IsNot Nothing Then
 
@@ -395,6 +397,7 @@ Public MustInherit Class RegistrySettingsProvider
             regKeyLocalMachine.Close()
 
         End If
+        End Try
 
     End Sub
 

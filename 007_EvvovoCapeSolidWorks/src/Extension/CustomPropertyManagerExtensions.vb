@@ -44,7 +44,7 @@ Namespace Extension
 
             ' Any result other than NotPresent returns the text, so a present but empty property
             ' yields "" rather than Nothing.
-            If propMgr.Get5(propertyName, True, resolvedValue, value, wasResolved) <> swCustomInfoGetResult_e.swCustomInfoGetResult_NotPresent Then
+            If propMgr.Get5(propertyName, True, value, resolvedValue, wasResolved) <> swCustomInfoGetResult_e.swCustomInfoGetResult_NotPresent Then
                 Return value
             Else
                 Return Nothing

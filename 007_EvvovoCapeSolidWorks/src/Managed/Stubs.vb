@@ -697,7 +697,7 @@ Namespace Managed
             ' The base graphics toggle runs first, and the assembly rebuild setting is applied
             ' after it.
             MyBase.ToggleGraphicsUpdate(enabled)
-            Assembly.EnableAssemblyRebuild = Not enabled
+            Assembly.EnableAssemblyRebuild = enabled
         End Sub
 #End Region
 

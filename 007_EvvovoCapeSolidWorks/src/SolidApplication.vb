@@ -581,7 +581,7 @@ Public Class SolidApplication
         Select Case culture
             Case "english" : Return CultureInfo.GetCultureInfo("en-GB")
             Case "german" : Return CultureInfo.GetCultureInfo("de-DE")
-            Case "chinese" : Return CultureInfo.GetCultureInfo("zh-CN")
+            Case "chinese" : Return CultureInfo.GetCultureInfo("zh-TW")
             Case "chinese-simplified" : Return CultureInfo.GetCultureInfo("zh-CHS")
             Case "czech" : Return CultureInfo.GetCultureInfo("cs-CZ")
             Case "french" : Return CultureInfo.GetCultureInfo("fr-FR")
@@ -657,6 +657,7 @@ Public Class SolidApplication
         ' created by the public constructor or by GetActiveApplication have version 0, so they
         ' restart with the unversioned progID.
         _swxApplication = CreateSwApp(_startVersion)
+        _handle = IntPtr.Zero
         state.Apply(_swxApplication)
     End Sub
 

@@ -69,9 +69,10 @@ Public Class SolidDrawing
 #Region "Events i.e. DocumentEvents_Event"
 
     Private Function _drawing_DestroyNotify2(DestroyType As Integer) As Integer Handles _drawing.DestroyNotify2
-        ' Unlike SolidPart, every destroy type raises OnDestroyingModel, not only an actual
-        ' destroy.
-        OnDestroyingModel(EventArgs.Empty)
+        ' Only an actual destroy raises OnDestroyingModel; a hidden window does not.
+        If DestroyType = swDestroyNotifyType_e.swDestroyNotifyDestroy Then
+            OnDestroyingModel(EventArgs.Empty)
+        End If
         Return 0
     End Function
 

@@ -110,7 +110,7 @@ Public Class SolidPart
         Dim manager As FeatureManager = Model.FeatureManager
         ' The angles are passed negated. The last two arguments ask for no copy and one
         ' instance, so the bodies are moved rather than duplicated.
-        Dim newFeature As Feature = manager.InsertMoveCopyBody2(0, 0, 0, 0, arrData(9), arrData(10), arrData(11), -bodyAlpha, -bodyBeta, -bodyGamma, False, 1)
+        Dim newFeature As Feature = manager.InsertMoveCopyBody2(arrData(9), arrData(10), arrData(11), 0, 0, 0, 0, -bodyAlpha, -bodyBeta, -bodyGamma, False, 1)
         Marshal.ReleaseComObject(manager)
 
         Return newFeature

@@ -131,7 +131,7 @@ Public Class SolidWorksJobsTest
             Dim shift = CType(_app.SldWorks.GetMathUtility(), MathUtility).CreateTransform(New Double() {1, 0, 0, 0, 1, 0, 0, 0, 1, 0.1, 0, 0, 1, 0, 0, 0})
             Assert.Equal("Body-Move/Copy1", original.TransformBodies(CType(shift, MathTransform)).Name)
             original.Save(_sw.PathOf("moved.sldprt"), True)
-            Assert.Contains("Feature: Body-Move/Copy1|MoveCopyBody|bodies=Boss-Extrude1;translation=0,0,0;rotationPoint=-0.1,0,0;angles=0,0,0", File.ReadAllLines(_sw.PathOf("moved.sldprt")))
+            Assert.Contains("Feature: Body-Move/Copy1|MoveCopyBody|bodies=Boss-Extrude1;translation=-0.1,0,0;rotationPoint=0,0,0;angles=0,0,0", File.ReadAllLines(_sw.PathOf("moved.sldprt")))
             _app.CloseDocument(original.Model)
         End Using
     End Sub

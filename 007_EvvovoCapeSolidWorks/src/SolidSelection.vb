@@ -563,7 +563,7 @@ Partial Public Class SolidSelection
             Case Global.SolidWorks.Interop.swconst.swSelectType_e.swSelCTHREADS
                 Return "CTHREAD"
             Case Global.SolidWorks.Interop.swconst.swSelectType_e.swSelDTMTARGS
-                Return "TDMTARG"
+                Return "DTMTARG"
             Case Global.SolidWorks.Interop.swconst.swSelectType_e.swSelPOINTREFS
                 Return "POINTREF"
             Case Global.SolidWorks.Interop.swconst.swSelectType_e.swSelDCABINETS

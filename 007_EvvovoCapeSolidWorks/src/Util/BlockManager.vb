@@ -216,6 +216,7 @@ Namespace Util
                 If _log.IsDebugEnabled Then _log.DebugFormat("Inserting block from existing definition '{0}'.", path)
 
                 Dim instance As SketchBlockInstance = _sketchManager.InsertSketchBlockInstance(definition, insertPoint, scaleFactor, 0)
+                If pointScaled Then Marshal.ReleaseComObject(insertPoint)
                 If instance Is Nothing Then Throw New SolidWorksException(String.Format(My.Resources.InsertSketchBlockFromInstanceFailed, path))
 
                 Return instance

@@ -28,6 +28,7 @@ Public Class SolidWorksJobsTest
             part.AddConfiguration("Long", "", True)
             Dim record As New DocumentRecord(part, New SolidPropertyManager(part.Model.Extension.CustomPropertyManager("")))
             record.SetInt32("Count", 3)
+            record.SetInt64("Big", 5000000000L)
             record.SetDouble("Width", 0.5)
             record.SetBoolean("Painted", True)
             record.SetDateTime("Made", New Date(2026, 12, 15))
@@ -37,6 +38,7 @@ Public Class SolidWorksJobsTest
             Assert.Equal(Of Object)({3, 0.5, True, New Date(2026, 12, 15), "Side"},
                                     {"Count", "Width", "Painted", "Made", "Name"}.Select(Function(n) record.Item(n)))
             Assert.Null(record.GetValue("Missing"))
+            Assert.Equal(5000000000L, record.GetInt64("Big"))
             Assert.True(ModelDoc2Extensions.SetPropertyForAllConfigs(part.Model, "Material", "Oak"))
             Assert.Equal({"Oak", "Oak", "Oak"}, {"", "Default", "Long"}.Select(Function(c) CustomPropertyManagerExtensions.GetProperty(part.Model.Extension.CustomPropertyManager(c), "Material")))
             Assert.Contains("Count", File.ReadAllText(_sw.PathOf("properties.sldprt")))

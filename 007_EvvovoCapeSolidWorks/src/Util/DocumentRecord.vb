@@ -134,7 +134,7 @@ Namespace Util
         End Function
 
         Public Function GetInt64(name As String) As Int64 Implements INamedDataRecord.GetInt64
-            Return _props.GetInt32(name)
+            Return Int64.Parse(_props.GetString(name), NumberStyles.Integer, CultureInfo.InvariantCulture)
         End Function
 
         Public Function GetString(name As String) As String Implements INamedDataRecord.GetString

@@ -128,9 +128,9 @@ Public Class SolidDirectoryEnumerator : Implements IEnumerator(Of SolidDocument)
             Me._currentDocument = Me._swApp.GetDocument()
 
             If Me._currentDocument IsNot Nothing Then
-                If Me._files.Contains(Me._currentDocument.Path) AndAlso Me.HandlesPath(Me._currentDocument.Path) Then
-                    Me._activeDocumentPath = Me._currentDocument.Path
+                Me._activeDocumentPath = Me._currentDocument.Path
 
+                If Me._files.Contains(Me._currentDocument.Path) AndAlso Me.HandlesPath(Me._currentDocument.Path) Then
                     Return True
                 Else
                     ' Not part of the enumeration. Only the wrapper is disposed, and the document

@@ -39,7 +39,7 @@ Namespace Util
     ''' </summary>
     ''' <param name="items">The collection of items to enumerate.</param>
     ''' <param name="releaseItems">Indicates whether each item is released after it has been processed.</param>
-    Public Iterator Function Enumerate(Of T)(items As Object,
+    Public Shared Iterator Function Enumerate(Of T)(items As Object,
                                              Optional releaseItems As Boolean = False) As IEnumerable(Of T)
       ' Nothing yields an empty sequence.
       If items Is Nothing Then Return

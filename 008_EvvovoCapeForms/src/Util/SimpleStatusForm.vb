@@ -131,9 +131,7 @@ Public Class SimpleStatusForm
 		' above the default one.
 		Me.StatusProgressBar.Minimum = progressMinimum
 		Me.StatusProgressBar.Maximum = progressMaximum
-		If progressMaximum <= 0 Then
-			Me.StatusProgressBar.Visible = False
-		End If
+		Me.StatusProgressBar.Visible = progressMaximum > 0
 	End Sub
 
 	Sub New(ByVal headerText As String, ByVal initialStatusText As String, ByVal progressMinimum As Integer, ByVal progressMaximum As Integer, ByVal initialStatusValue As Integer)

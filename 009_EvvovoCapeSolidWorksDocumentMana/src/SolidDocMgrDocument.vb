@@ -329,7 +329,7 @@ Public Class SolidDocMgrDocument
         ' This is reached only when both the German and the English property hold a value. The
         ' culture decides which one is used.
         If Not [String].IsNullOrEmpty(formatGerman) AndAlso Not [String].IsNullOrEmpty(formatEnglish) Then
-            Dim preferEnglish As Boolean = (Thread.CurrentThread.CurrentUICulture.TwoLetterISOLanguageName = "de")
+            Dim preferEnglish As Boolean = (Thread.CurrentThread.CurrentUICulture.TwoLetterISOLanguageName <> "de")
 
             _log.WarnFormat("Different German ({0}) and English ({1}) formats in '{2}' detected. Prefer English format = {3}", formatGerman, formatEnglish, Me, preferEnglish)
 
@@ -1188,6 +1188,7 @@ Public Class SolidDocMgrDocument
                 sldConfig.SetCustomProperty(propertyName, propertyValue)
             Else
                 sldConfig.DeleteCustomProperty(propertyName)
+                Me.ReloadCustomPropertyNames(configName)
             End If
         Else
             If propertyValue IsNot Nothing Then
@@ -1394,7 +1395,8 @@ Public Class SolidDocMgrDocument
                         modified = True
                     Else
                         ' Configurations handled before the failure keep their new values, and
-                        ' this one is not released.
+                        ' this one is released before throwing.
+                        Marshal.ReleaseComObject(configuration)
                         Throw New SolidWorkDocMgrException("Failed to add custom property for config.")
                     End If
                 End If

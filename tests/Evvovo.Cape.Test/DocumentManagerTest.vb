@@ -111,6 +111,8 @@ Public Class DocumentManagerTest
             document.SetCustomProperty("Length", 12.5)
             document.SetCustomProperty("Secret", "x", False)
             document.SetCustomPropertyOnConfig("Long", "Painted", True)
+            document.SetCustomPropertyOnConfig("Long", "Painted", CType(Nothing, String))
+            document.SetCustomPropertyOnConfig("Long", "Painted", True)
             Assert.True(document.SetCustomPropertyForAllConfigs("Material", "Oak"))
             Assert.False(document.SetCustomPropertyForAllConfigs("Material", "Oak"))
             Dim record As IUpdatableNamedDataRecord = New DocMgrConfigRecord(document, "Default")

@@ -57,6 +57,9 @@ Public Class SolidDocumentManagerApplication
         ' Unknown type lets the Document Manager pick part, assembly or drawing from the file
         ' itself. True allows opening read-only.
         objDmDoc = _dmApplication.GetDocument(modelPath, SwDmApp.SwDmDocumentType.swDmDocumentUnknown, True, swDmDocOpenError)
+        If objDmDoc Is Nothing Then
+            Throw New SolidWorkDocMgrOpenException(modelPath, swDmDocOpenError)
+        End If
 
         ' pruefen, ob die gesuchte benutzerdefinierte Eigenschaft als benutzerdefinierte Eigenschaft vorhanden ist
         Dim propValue As String

@@ -117,6 +117,7 @@ Public Class DocumentManagerTest
             Assert.False(document.SetCustomPropertyForAllConfigs("Material", "Oak"))
             Dim record As IUpdatableNamedDataRecord = New DocMgrConfigRecord(document, "Default")
             record.SetInt32("Count", 3)
+            record.SetInt64("Big", 5000000000L)
             record.Save()
         End Using
         Using document = _manager.OpenDocument(part, True)
@@ -127,6 +128,7 @@ Public Class DocumentManagerTest
             Assert.Equal("Oak", document.GetCustomPropertyOnConfig("Long", "Material"))
             Assert.Equal("Oak", document.GetCustomProperty("Material"))
             Assert.Equal(3, DirectCast(New DocMgrConfigRecord(document, "Default"), INamedDataRecord).GetInt32("Count"))
+            Assert.Equal(5000000000L, DirectCast(New DocMgrConfigRecord(document, "Default"), INamedDataRecord).GetInt64("Big"))
             Assert.Throws(Of ArgumentException)(Sub() document.SetCustomPropertyOnConfig("None", "a", "b"))
         End Using
     End Sub

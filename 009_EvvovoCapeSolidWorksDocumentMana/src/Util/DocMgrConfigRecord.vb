@@ -144,7 +144,9 @@ Namespace Util
         End Function
 
         Private Function GetInt64(name As String) As Long Implements INamedDataRecord.GetInt64
-            Return _document.GetCustomPropertyOnConfigAsInt32(_config, name)
+            Dim str As String = GetString(name)
+            If String.IsNullOrEmpty(str) Then Return _document.GetCustomPropertyOnConfigAsInt32(_config, name)
+            Return Long.Parse(str, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture)
         End Function
 
         Private Function GetString(name As String) As String Implements INamedDataRecord.GetString

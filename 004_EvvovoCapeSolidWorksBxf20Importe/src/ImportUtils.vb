@@ -91,7 +91,6 @@ Friend NotInheritable Class ImportUtils
                 Try
                     transform = DirectCast(machining, ITransformableLink).CreateTransform(ctx, parentTransform)
                     Dim machiningInstance = machining.GetMachiningInstance(ctx)
-                    Dim concrete = TryCast(machining, MachiningLink)
                     machiningInstance.AddToCollector(ctx, groupBuilder, Nothing, transform)
                 Catch ex As Exception
                     AddMessage(ctx.BxfContext, MessageLevel.[Error], $"Failed to add machining {machining.ReferenceId}.", ex)

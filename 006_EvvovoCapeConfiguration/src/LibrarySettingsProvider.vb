@@ -134,13 +134,8 @@ Public Class LibrarySettingsProvider
                 Else
 
                     ' If the value is still the default value, skip saving it to the new config.
-                    Dim oldSetting As SettingElement = Nothing
-                    If userSettingsSection IsNot Nothing Then
-                        oldSetting = userSettingsSection.Settings.[Get](value.Name)
-                    End If
-                    If oldSetting IsNot Nothing Then
-                        SetValue(value.Property, oldSetting, value)
-                    End If
+                    Dim oldSetting As SettingElement = userSettingsSection?.Settings.[Get](value.Name)
+                    If oldSetting IsNot Nothing Then SetValue(value.Property, oldSetting, value)
                     ' After SetValue the value must not count as changed, or SetPropertyValues
                     ' would write it out.
                     value.IsDirty = False

@@ -71,14 +71,14 @@ Public Structure Coordinates
             ' Group 1 fails only when the input held no numbers at all.
             If match.Groups(1).Success Then
                 Dim x, y, z As Double
-                If Not (Double.TryParse(match.Groups(2).Value, NumberStyles.Float, CultureInfo.InvariantCulture, x) AndAlso
-                        Double.TryParse(match.Groups(3).Value, NumberStyles.Float, CultureInfo.InvariantCulture, y) AndAlso
-                        Double.TryParse(match.Groups(4).Value, NumberStyles.Float, CultureInfo.InvariantCulture, z)) Then
-                    Throw New InvalidOperationException(String.Format(CultureInfo.CurrentUICulture, "Invalid vector value '{0}'.", value))
+                If Double.TryParse(match.Groups(2).Value, NumberStyles.Float, CultureInfo.InvariantCulture, x) AndAlso
+                   Double.TryParse(match.Groups(3).Value, NumberStyles.Float, CultureInfo.InvariantCulture, y) AndAlso
+                   Double.TryParse(match.Groups(4).Value, NumberStyles.Float, CultureInfo.InvariantCulture, z) Then
+                    Return New Coordinates(x, y, z)
                 End If
-                Return New Coordinates(x, y, z)
+            Else
+                Return Zero
             End If
-            Return Zero
         End If
         ' Malformed input raises InvalidOperationException, not FormatException.
         Throw New InvalidOperationException(String.Format(CultureInfo.CurrentUICulture, "Invalid vector value '{0}'.", value))

@@ -65,6 +65,7 @@ Public Class DirectoryArticleLocator
 		Dim files() As String = Directory.GetFiles(_directory, String.Format(CultureInfo.InvariantCulture, "*{0}*.sld*", findValue), If(_recursive, SearchOption.AllDirectories, SearchOption.TopDirectoryOnly))
 		Dim assemblyMatch As String = Nothing
 		Dim preferredExtension As String = If(preferPart, ".sldprt", ".sldasm")
+		Dim otherExtension As String = If(preferPart, ".sldasm", ".sldprt")
 
 		For Each file In files
 			' Ignore temporary files.
@@ -77,9 +78,8 @@ Public Class DirectoryArticleLocator
 				Return file
 			End If
 
-			' No match in preferred format. Go for assembly then.
-			Dim extension As String = Path.GetExtension(file)
-			If ".sldasm".Equals(extension, StringComparison.OrdinalIgnoreCase) OrElse ".sldprt".Equals(extension, StringComparison.OrdinalIgnoreCase) Then
+			' No match in preferred format. Go for the other model format then.
+			If otherExtension.Equals(Path.GetExtension(file), StringComparison.OrdinalIgnoreCase) Then
 				assemblyMatch = file
 			End If
 		Next

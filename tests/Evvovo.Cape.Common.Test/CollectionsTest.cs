@@ -5,6 +5,9 @@ using Evvovo.Cape.Common.Collections;
 using Evvovo.Cape.Common.Util;
 using Xunit;
 
+// Mono's runtime can crash when test classes load and run in parallel.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace Evvovo.Cape.Common.Test
 {
     public class CollectionsTest

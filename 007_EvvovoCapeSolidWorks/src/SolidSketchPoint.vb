@@ -6,13 +6,7 @@ Public Class SolidSketchPoint
     Inherits SolidPoint
     Implements IDisposable
 
-    Private _sketchPoint As Global.SolidWorks.Interop.sldworks.SketchPoint
-
     Public ReadOnly Property SketchPoint As Global.SolidWorks.Interop.sldworks.SketchPoint
-        Get
-            Return _sketchPoint
-        End Get
-    End Property
 
     Public Sub New(sketchPoint As Global.SolidWorks.Interop.sldworks.SketchPoint)
         If sketchPoint Is Nothing Then

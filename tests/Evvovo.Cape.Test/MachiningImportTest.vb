@@ -86,7 +86,9 @@ Public Class MachiningImportTest
         Assert.Contains(String.Format(Res.FailedToApplyMachiningTo, Res.BxfTypeRounding, "ROUNDING", "40100720CHAMFERCHAMFER.sldprt"), _fx.Status)
 
         Using swApp As New SolidApplication(_fx.Addin.Application, False),
-              part = CType(swApp.OpenDocument(Path.Combine(_fx.Addin.ArticleDirectory, "40100720.sldprt"), False), SolidPart)
+              part = CType(swApp.OpenDocument(Path.Combine(_fx.Addin.ArticleDirectory, "40100720.sldprt"), False), SolidPart),
+              ctx As New Bxf20.Importer.SwxContext(swApp)
+            Assert.Empty(part.FindEdges(ctx, Coordinates.Zero, New Coordinates(0.3, 0, 0)))
             Dim edges = CType(CType(CType(part.Part.GetBodies2(0, False), Object())(0), Body2).GetEdges(), Object()).Take(2).Cast(Of Edge)()
             part.CreateChamfer(edges, 0.001)
             part.Save(Path.Combine(_fx.Addin.Directory, "chamfered.sldprt"), True)

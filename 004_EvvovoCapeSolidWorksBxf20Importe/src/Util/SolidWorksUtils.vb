@@ -59,9 +59,8 @@ Namespace Util
         End Function
 
         ''' <summary>
-        ''' True when the edge is parallel to start→end in either orientation, and either edgeStart
-        ''' lies at or beyond startPoint along that direction, or endPoint lies at or beyond
-        ''' edgeEnd.
+        ''' True when the edge is parallel to start→end in either orientation, edgeStart lies at
+        ''' or beyond startPoint along that direction, and endPoint lies at or beyond edgeEnd.
         ''' </summary>
         Public Shared Function EdgeMatches(ByVal ctx As SwxContext, ByVal edge As SW.Edge, ByVal startPoint As Coordinates, ByVal endPoint As Coordinates) As Boolean
             Dim swStartVertex As SW.Vertex = edge.GetStartVertex()
@@ -122,7 +121,7 @@ Namespace Util
             Marshal.ReleaseComObject(expectedEndVector)
 
             ' A zero-length vector means the points coincide, which counts as a match.
-            Dim result As Boolean = VectorEqualsOrZeroLength(normalStart, expectedEdgeNormal) OrElse _
+            Dim result As Boolean = VectorEqualsOrZeroLength(normalStart, expectedEdgeNormal) AndAlso _
                 VectorEqualsOrZeroLength(normalEnd, expectedEdgeNormal)
 
             Marshal.ReleaseComObject(normalStart)

@@ -327,8 +327,9 @@ Public MustInherit Class RegistrySettingsProvider
             ' Values that were not changed are left untouched in the registry.
             If value.IsDirty Then
 
-                'a property needs to be written on Registry
-                Dim valueToWrite As Object = GetValueToWrite(value)
+                'a property needs to be written on Registry. The registry holds no null value, so
+                ' Nothing is written as an empty string.
+                Dim valueToWrite As Object = If(GetValueToWrite(value), String.Empty)
 
                 'check if is a UserScope setting or ApplicationScopeSettings
                 If value.Property.Attributes.ContainsKey(GetType(System.Configuration.UserScopedSettingAttribute)) Then

@@ -104,6 +104,9 @@ Public Class RegistrySettingsTest
             Using key = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\EvvovoCapeTest")
                 Assert.Equal("/data", key.GetValue("Folder"))
             End Using
+            settings.Folder = Nothing
+            settings.Save()
+            Assert.Equal("", New RegistrySettings().Folder)
         Finally
             Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\EvvovoCapeTest", False)
             Using hkLM = Microsoft.Win32.RegistryKey.OpenBaseKey(Microsoft.Win32.RegistryHive.LocalMachine, Microsoft.Win32.RegistryView.Registry64)

@@ -31,10 +31,10 @@ namespace Evvovo.Cape.Common.Test
         [Fact]
         public void CsvReader_ReadsTermsWithQuotedSeparatorsAndLineBreaks()
         {
-            using (var reader = new CsvReader(new StringReader("a,\"b,\"\"c\"\"\",\"x\ny\"\r\nlast"), ',', 4))
+            using (var reader = new CsvReader(new StringReader("a,\"b,\"\"c\"\"\",\"x\ny\"\r\nlast,\"\",\"\"\"\""), ',', 4))
             {
                 Assert.Equal(new[] { "a", "b,\"c\"", "x\ny" }, reader.ReadLine().ToArray());
-                Assert.Equal(new[] { "last" }, reader.ReadLine().ToArray());
+                Assert.Equal(new[] { "last", "", "\"" }, reader.ReadLine().ToArray());
                 Assert.Equal(CsvReader.ReadResult.EndOfStream, reader.Read());
             }
         }

@@ -165,6 +165,13 @@ namespace Evvovo.Cape.Common.IO
                             // literal text.
                             isCurrentQuote = false; //unescape quote.
                         }
+                        else if (!isQuotedMode)
+                        {
+                            // Outside quotes a quote opens a quoted section, so "" is an empty
+                            // quoted value.
+                            isQuotedMode = true;
+                            continue;
+                        }
                         else
                         {
                             //don't add quote (is escape character).
@@ -174,8 +181,8 @@ namespace Evvovo.Cape.Common.IO
                     }
                     else if (isCurrentQuote)
                     {
-                        // A lone quote followed by another character opens or closes a quoted
-                        // section.
+                        // A lone quote inside quotes followed by another character closes the
+                        // quoted section.
                         isQuotedMode = !isQuotedMode; //toggle quoted mode.
                         isCurrentQuote = false;
                     }
